@@ -1,0 +1,4 @@
+Module Operador
+    Public CodigoUsuario As Integer
+    Public UsuarioQuavetixApp As Boolean
+End Module
