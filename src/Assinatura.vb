@@ -66,9 +66,6 @@ Friend Class Assinatura
         If IsNothing(certificado) Then
             Exit Sub
         End If
-        ' Lets SignedXml resolve the rsa-sha256 URI used below.
-        CryptoConfig.AddAlgorithm(GetType(Deployment.Internal.CodeSigning.RSAPKCS1SHA256SignatureDescription), "http://www.w3.org/2001/04/xmldsig-more#rsa-sha256")
-
         Dim keyInfo As KeyInfo
         keyInfo = New KeyInfo()
         keyInfo.AddClause(New KeyInfoX509Data(certificado))

@@ -43,7 +43,6 @@ Module Database
                 Dgv.Rows.Add(a)
             End While
             pg.Close()
-            pg = Nothing
         End Using
     End Sub
 End Module
