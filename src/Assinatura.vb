@@ -40,6 +40,7 @@ Friend Class Assinatura
 
         Dim ObjRSA As RSACryptoServiceProvider
         ObjRSA = CType(certificado.PrivateKey, RSACryptoServiceProvider)
+        If String.IsNullOrEmpty(ObjRSA.CspKeyContainerInfo.KeyContainerName) Then Return ObjRSA
 
         ' The key's own provider and container are reused so the same container is reopened with
         ' the PIN.
