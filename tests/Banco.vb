@@ -8,6 +8,7 @@ Public MustInherit Class Banco
     Implements IDisposable
 
     Private Shared ReadOnly Servidor As String = If(Environment.GetEnvironmentVariable("RALVANIA_TEST_DB"), "Host=127.0.0.1;Username=ralvania;Password=ralvania") & ";Pooling=false"
+    Private Shared ReadOnly Nome As String = If(Environment.GetEnvironmentVariable("RALVANIA_TEST_NAME"), "ralvania_teste")
     Private Shared TemplatePronto As Boolean
 
     Public Shared ReadOnly Property Raiz As String
@@ -29,14 +30,14 @@ Public MustInherit Class Banco
 
     Protected Sub New()
         If Not TemplatePronto Then
-            Admin("DROP DATABASE IF EXISTS ralvania_modelo WITH (FORCE)")
-            Admin("CREATE DATABASE ralvania_modelo")
-            Admin(File.ReadAllText(Path.Combine(Raiz, "db", "schema.sql")), "ralvania_modelo")
+            Admin("DROP DATABASE IF EXISTS " & Nome & "_modelo WITH (FORCE)")
+            Admin("CREATE DATABASE " & Nome & "_modelo")
+            Admin(File.ReadAllText(Path.Combine(Raiz, "db", "schema.sql")), Nome & "_modelo")
             TemplatePronto = True
         End If
-        Admin("DROP DATABASE IF EXISTS ralvania_teste WITH (FORCE)")
-        Admin("CREATE DATABASE ralvania_teste TEMPLATE ralvania_modelo")
-        Database.Conn = New PgSqlConnection(Servidor & ";Database=ralvania_teste")
+        Admin("DROP DATABASE IF EXISTS " & Nome & " WITH (FORCE)")
+        Admin("CREATE DATABASE " & Nome & " TEMPLATE " & Nome & "_modelo")
+        Database.Conn = New PgSqlConnection(Servidor & ";Database=" & Nome)
         Database.Conn.Open()
     End Sub
 

@@ -6,4 +6,5 @@ export PGPASSWORD=ralvania MONO_IOMAP=all
 if ! pg_lsclusters -h | grep -q online; then pg_ctlcluster 15 main start; fi
 su postgres -c "psql -tAc \"SELECT 1 FROM pg_roles WHERE rolname='ralvania'\"" | grep -q 1 ||
   su postgres -c "psql -c \"CREATE ROLE ralvania LOGIN SUPERUSER PASSWORD 'ralvania'\""
+export RALVANIA_TEST_CERT="$(tests/certificado.sh)"
 xvfb-run -a dotnet test tests/RalvaNia.Tests.vbproj "$@"
