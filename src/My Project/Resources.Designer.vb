@@ -65,5 +65,11 @@ Namespace My.Resources
                 Return CType(ResourceManager.GetObject("btSair32", resourceCulture), System.Drawing.Bitmap)
             End Get
         End Property
+
+        Friend ReadOnly Property xmldsig_core_schema() As String
+            Get
+                Return ResourceManager.GetString("xmldsig_core_schema", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
