@@ -71,5 +71,11 @@ Namespace My.Resources
                 Return ResourceManager.GetString("xmldsig_core_schema", resourceCulture)
             End Get
         End Property
+
+        Friend ReadOnly Property evtCAT() As String
+            Get
+                Return ResourceManager.GetString("evtCAT", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
