@@ -48,13 +48,13 @@ Public Class Esocial_s2221
                         item = New Esocial_s2221 With {
                           ._id = dr.Item("id"),
                           ._funcionario_id = dr.Item("funcionario_id"),
-                          ._nrrecibo = dr.Item("nrrecibo"),
+                          ._nrrecibo = DBNullToNothing(dr.Item("nrrecibo")),
                           ._dtexame = dr.Item("dtexame"),
                           ._cnpjlab = dr.Item("cnpjlab"),
                           ._codseqexame = dr.Item("codseqexame"),
                           ._nmmed = dr.Item("nmmed"),
-                          ._nrcrm = dr.Item("nrcrm"),
-                          ._ufcrm = dr.Item("ufcrm")
+                          ._nrcrm = DBNullToNothing(dr.Item("nrcrm")),
+                          ._ufcrm = DBNullToNothing(dr.Item("ufcrm"))
                           }
                         ' Only the first row is read. Any further rows with the same id are
                         ' ignored.
