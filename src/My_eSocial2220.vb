@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Xml
 Imports Devart.Data.PostgreSql
-Imports RalvaNia.eSocial2220nt03_2025_22_04_2025
+Imports RalvaNia.eSocial2220_2026_07_01
 
 ''' <summary>
 ''' Builds the eSocial S-2220 event for one ASO. Data problems are collected into a single message

@@ -1,5 +1,5 @@
 Imports System.Xml
-Imports RalvaNia.eSocial2240nt03_2025_22_04_2025
+Imports RalvaNia.eSocial2240_2026_07_01
 Imports Devart.Data.PostgreSql
 
 Public Class My_eSocial2240

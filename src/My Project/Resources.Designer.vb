@@ -71,5 +71,35 @@ Namespace My.Resources
                 Return ResourceManager.GetString("xmldsig_core_schema", resourceCulture)
             End Get
         End Property
+
+        Friend ReadOnly Property evtExclusao() As String
+            Get
+                Return ResourceManager.GetString("evtExclusao", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property evtExpRisco() As String
+            Get
+                Return ResourceManager.GetString("evtExpRisco", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property evtMonit() As String
+            Get
+                Return ResourceManager.GetString("evtMonit", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property evtToxic() As String
+            Get
+                Return ResourceManager.GetString("evtToxic", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property tipos() As String
+            Get
+                Return ResourceManager.GetString("tipos", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
