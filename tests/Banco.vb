@@ -51,6 +51,15 @@ Public MustInherit Class Banco
         End Using
     End Function
 
+    ''' <summary>Writes the XSD resources where eSocial_Form.GravaXSD does, for the builders to validate against.</summary>
+    Protected Shared Sub GravaXsd()
+        Dim caminho = "C:\Recursos\Quavetix\eSocial\XSD\"
+        Directory.CreateDirectory(caminho)
+        For Each n In {"evtExclusao", "evtExpRisco", "evtMonit", "evtToxic", "tipos", "xmldsig-core-schema"}
+            File.WriteAllText(caminho & n & ".xsd", RalvaNia.My.Resources.ResourceManager.GetString(n.Replace("-", "_")))
+        Next
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Database.Conn.Close()
     End Sub
