@@ -38,7 +38,7 @@ ELSE f.enviareventofuncionario END AS enviareventofuncionario
 FROM public.funcionarios a
 LEFT JOIN public.pacientes p ON p.codpaci = a.codpaci
 LEFT JOIN public.firmas	f ON f.codfirma = a.codfirma
-WHERE a.codfuncionario = " & codigo
+WHERE a.codfuncionario = (SELECT codfuncionario FROM esocial.esocial_s2240 WHERE codigo = " & codigo & ")"
             Else
                 MsgBox("Envio do evento " & NrEvento & " por email, não foi configurado.")
                 Exit Sub
