@@ -549,6 +549,7 @@ CREATE TABLE esocial.esocial_envelope_s2240_avulso (
 CREATE TABLE eventos_avulsos.pessoas (
     codigo      integer PRIMARY KEY,
     nome        text,
+    cpf         varchar(11),
     codoperador integer
 );
 

@@ -54,7 +54,7 @@ Public MustInherit Class Banco
     ''' <summary>Writes the XSD resources where eSocial_Form.GravaXSD does, for the builders to validate against.</summary>
     Protected Shared Sub GravaXsd()
         Dim caminho = "C:\Recursos\Quavetix\eSocial\XSD\"
-        Directory.CreateDirectory(caminho)
+        Directory.CreateDirectory(Path.GetDirectoryName(caminho))
         For Each n In {"evtExclusao", "evtExpRisco", "evtMonit", "evtToxic", "tipos", "xmldsig-core-schema"}
             File.WriteAllText(caminho & n & ".xsd", RalvaNia.My.Resources.ResourceManager.GetString(n.Replace("-", "_")))
         Next

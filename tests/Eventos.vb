@@ -146,7 +146,7 @@ Public Class Eventos
         Assert.True(My_eSocial2240.S2240(5, Pasta, False, New Certificado(), doc))
         Arquivo("S-2240-" & Mes & "-env-esocial-evtExpRisco-12345678901-Jose da Silva.xml", False)
         EnviaEmail.Parcial(True, 2240, 5, doc)
-        Assert.Equal("rh@empresa.com.br", Sql("SELECT string_agg(m.email, ',') FROM esocial.email_s2240 e JOIN envioemail m ON m.codigo = e.codigo_email WHERE e.codigo_esocial_s2240 = :p1 AND m.evento_xml = :p2", 5, doc.OuterXml))
+        Assert.Equal("rh@empresa.com.br", Sql("SELECT string_agg(m.email, ',') FROM esocial.email_s2240 e JOIN envioemail m ON m.codigo = e.codigo_email WHERE e.codigo_esocial_s2240 = :p1 AND m.evento_xml = :p2", 5, doc.OuterXml).ToString())
     End Sub
 
     <Fact>
