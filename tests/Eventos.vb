@@ -33,6 +33,10 @@ Public Class Eventos
         Ins("corpoasos (codaso, codtpexame, data, realizado, resultado)", codaso, 1, data, realizado, 1)
     End Sub
 
+    Private Shared Sub Toxicologico()
+        Ins("esocial.esocial_s2221 (id, funcionario_id, nrrecibo, dtexame, cnpjlab, codseqexame, nmmed, nrcrm, ufcrm)", 1, 1, "", #2025-02-03#, "11222333000181", "AB123456789", "Ana Souza", "12345", "SP")
+    End Sub
+
     Private Shared Sub S2240(docaval As String)
         Ins("esocial.esocial_s2240 (codigo, codfuncionario, ideevento_indretif, ideevento_nrrecibo, ideempregador_tpinsc, ideempregador_nrinsc, idevinculo_cpftrab, idevinculo_matricula, idevinculo_codcateg, infoexprisco_dtinicondicao, infoamb_localamb, infoamb_dscsetor, infoamb_tpinsc, infoamb_nrinsc, infoativ_dscativdes, obs_obscompl)",
             5, 1, 1, "", 1, "", "", "M001", 101, #2025-01-02#, 1, "Produção", 1, "12345678000195", "Operar prensa", "Observação")
@@ -116,16 +120,16 @@ Public Class Eventos
     End Sub
 
     <Theory, InlineData(True), InlineData(False)>
-    Public Async Function S2221(assina As Boolean) As Task
-        Ins("esocial.esocial_s2221 (id, funcionario_id, nrrecibo, dtexame, cnpjlab, codseqexame, nmmed, nrcrm, ufcrm)", 1, 1, "", #2025-02-03#, "11222333000181", "AB123456789", "Ana Souza", "12345", "SP")
+    Public Async Function S2221_Empresa(assina As Boolean) As Task
+        Toxicologico()
         Assert.True(Await New My_eSocial2221().S2221(1, Pasta, assina, New Certificado()))
         Dim xml = Arquivo("S-2221-" & Mes & "-env-esocial-evtToxic-12345678901-Jose da Silva.xml", assina)
         Assert.Equal({"1", "M001", "2025-02-03", "SP"}, {"indRetif", "matricula", "dtExame", "ufCRM"}.Select(Function(e) Valor(xml, e)))
     End Function
 
     <Fact>
-    Public Async Function S2221_SemMatricula_Falha() As Task
-        Ins("esocial.esocial_s2221 (id, funcionario_id, nrrecibo, dtexame, cnpjlab, codseqexame, nmmed, nrcrm, ufcrm)", 1, 1, "", #2025-02-03#, "11222333000181", "AB123456789", "Ana Souza", "", "")
+    Public Async Function S2221_Empresa_SemMatricula_Falha() As Task
+        Toxicologico()
         Sql("UPDATE funcionarios SET matricula = NULL")
         Falha("Evento 2221 (Toxicológico) aceita somente matrícula.", Await Assert.ThrowsAnyAsync(Of Exception)(Function() New My_eSocial2221().S2221(1, Pasta, True, New Certificado())), False)
     End Function
@@ -157,7 +161,7 @@ Public Class Eventos
     End Sub
 
     <Theory, InlineData(2220, True), InlineData(2240, False)>
-    Public Sub S3000(evento As Integer, assina As Boolean)
+    Public Sub S3000_Empresa(evento As Integer, assina As Boolean)
         Ins("esocial.s3000 (codigo, tpevento, nrrecibo)", 1, evento, "1.2.0000000000000000001")
         If evento = 2220 Then
             Aso(1, True, "1.1.0000000000000000001", #2025-03-10#)
