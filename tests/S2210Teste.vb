@@ -15,12 +15,12 @@ Public Class S2210Teste
     Private Shared ReadOnly ValOpcionais As Object() = {True, "1.2.0000000000000000001", "14:30", "02:15", "2026-01-11", "Obs", "2026-01-09", True, "Galpão", "R", "Sala 2", "Centro", "01001000", 3550308, "SP", "105", "01001", 1, "12345678000195", "Corte", "Corte", "Obs", "SP", "1.2.0000000000000000002"}
 
     Public Sub New()
-        GravaXsdCAT()
+        GravaXsd()
         If Directory.Exists(Pasta) Then Directory.Delete(Pasta, True)
         Sql("INSERT INTO firmas (codfirma, cgc, cgccpfcnpj) VALUES (1, :p1, '1')", "12.345.678/0001-95")
         Sql("INSERT INTO pacientes (codpaci, nome, cic) VALUES (1, :p1, :p2)", "Ana", "123.456.789-09")
         Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula) VALUES (1, 1, 1, :p1)", "M1")
-        Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, cpf) VALUES (1, :p1, :p2)", "Ana", "123.456.789-09")
+        Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, cpf) VALUES (1, :p1, :p2)", "Ana", "12345678909")
         Sql("UPDATE esocial.esocial_parametros SET valor = :p1 WHERE parametro = 'Certificado'", Serial)
     End Sub
 
@@ -48,7 +48,7 @@ Public Class S2210Teste
         Dim sinal = doc.GetElementsByTagName("Signature", "http://www.w3.org/2000/09/xmldsig#")
         Assert.Equal(If(Assina, 1, 0), sinal.Count)
         If Assina Then
-            Dim sx As New Security.Cryptography.Xml.SignedXml(doc)
+            Dim sx As New SignedXml(doc)
             sx.LoadXml(sinal(0))
             Assert.True(sx.CheckSignature(Assinatura.EscolherCertificado(Serial), True))
         End If
