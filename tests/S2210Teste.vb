@@ -17,11 +17,11 @@ Public Class S2210Teste
     Public Sub New()
         GravaXsd()
         If Directory.Exists(Pasta) Then Directory.Delete(Pasta, True)
-        Sql("INSERT INTO firmas (codfirma, cgc, cgccpfcnpj) VALUES (1, :p1, '1')", "12.345.678/0001-95")
-        Sql("INSERT INTO pacientes (codpaci, nome, cic) VALUES (1, :p1, :p2)", "Ana", "123.456.789-09")
-        Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula) VALUES (1, 1, 1, :p1)", "M1")
-        Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, cpf) VALUES (1, :p1, :p2)", "Ana", "12345678909")
-        Sql("UPDATE esocial.esocial_parametros SET valor = :p1 WHERE parametro = 'Certificado'", Serial)
+        Sql("INSERT INTO firmas (codfirma, cgc, cgccpfcnpj) VALUES (:p1, :p2, :p3)", 1, "12.345.678/0001-95", "1")
+        Sql("INSERT INTO pacientes (codpaci, nome, cic) VALUES (:p1, :p2, :p3)", 1, "Ana", "123.456.789-09")
+        Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula) VALUES (:p1, :p1, :p1, :p2)", 1, "M1")
+        Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, cpf) VALUES (:p1, :p2, :p3)", 1, "Ana", "12345678909")
+        Sql("UPDATE esocial.esocial_parametros SET valor = :p1 WHERE parametro = :p2", Serial, "Certificado")
     End Sub
 
     ' Inserts a report; Trabalhador names the worker's columns (each after a comma), Valores their values.
