@@ -500,7 +500,7 @@ LEFT JOIN eventos_avulsos.pessoas p ON p.codigo = e.codigo_pessoa
 LEFT JOIN esocial.esocial_envelope_s2220_avulso env ON env.cods2220 = e.codigo
 LEFT JOIN esocial.esocial_envelope envelope ON envelope.codigo = env.codigo_envelope
 WHERE p.codoperador = " & Operador.CodigoUsuario & " AND " & whereStatus & " AND
-env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2220_avulso GROUP BY cods2220)
+(env.codigo ISNULL OR env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2220_avulso GROUP BY cods2220))
 
 UNION ALL
 
@@ -521,7 +521,7 @@ LEFT JOIN eventos_avulsos.pessoas p ON p.codigo = e.codigo_pessoa
 LEFT JOIN esocial.esocial_envelope_s2240_avulso env ON env.cods2240 = e.codigo
 LEFT JOIN esocial.esocial_envelope envelope ON envelope.codigo = env.codigo_envelope
 WHERE p.codoperador = " & Operador.CodigoUsuario & " AND " & whereStatus & " AND
-env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2240_avulso GROUP BY cods2240)
+(env.codigo ISNULL OR env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2240_avulso GROUP BY cods2240))
 ) tab ORDER BY evento"
 
         MontaSQLAvulso = SQLEvt2220

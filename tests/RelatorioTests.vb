@@ -88,6 +88,7 @@ Public Class RelatorioTests
     <InlineData(9, False, 0, 2, False, "2220 ASO - S20p|2240 S40p")>
     <InlineData(7, False, -1, 2, False, "2210 S10|2220 ASO - A20|2220 ASO - S20|2240 S40")>
     <InlineData(7, True, 0, 2, False, "2220 ASO - A20")>
+    <InlineData(7, True, 0, 0, False, "2240 A40|2240 E40a")>
     Public Sub Relatorio_ListaOsEventosDaEscolha(codoperador As Integer, app As Boolean, firma As Integer, status As Short, periodo As Boolean, esperado As String)
         Operador.CodigoUsuario = codoperador
         Operador.UsuarioQuavetixApp = app
