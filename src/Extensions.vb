@@ -16,7 +16,7 @@ Module Extensions
         arr(arr.Length - 1) = item
     End Sub
     <System.Runtime.CompilerServices.Extension()> _
-    Public Function ToXElement(Of T)(obj As Object) As XElement
+    Public Function ToXElement(Of T)(obj As T) As XElement
         Using memoryStream As New MemoryStream()
             Using streamWriter As TextWriter = New StreamWriter(memoryStream)
                 Dim xmlSerializer As New XmlSerializer(GetType(T))
@@ -37,6 +37,7 @@ Module Extensions
         xDocument.AppendChild(xDocument.ImportNode(XmlElement, True))
         Return FromXElement(Of T)(XElement.Parse(xDocument.InnerXml))
     End Function
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function DeserializeObject(Of T)(ByVal objString As String) As T
         Dim returnValue As Object = Nothing
         Dim serializer As XmlSerializer = New XmlSerializer(GetType(T))

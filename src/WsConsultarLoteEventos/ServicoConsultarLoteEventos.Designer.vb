@@ -15,4 +15,56 @@ Public Interface ServicoConsultarLoteEventos
     Function ConsultarLoteEventosAsync(ByVal request As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest) As System.Threading.Tasks.Task(Of RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse)
     
 End Interface
+
+<System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+ System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+ System.ServiceModel.MessageContractAttribute(WrapperName:="ConsultarLoteEventos", WrapperNamespace:="http://www.esocial.gov.br/servicos/empregador/lote/eventos/envio/consulta/retornoProcessam"& _ 
+        "ento/v1_1_0", IsWrapped:=true)>  _
+Partial Public Class ConsultarLoteEventosRequest
+    
+    <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://www.esocial.gov.br/servicos/empregador/lote/eventos/envio/consulta/retornoProcessam"& _ 
+        "ento/v1_1_0", Order:=0)>  _
+    Public consulta As System.Xml.Linq.XElement
+End Class
+
+<System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),  _
+ System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced),  _
+ System.ServiceModel.MessageContractAttribute(WrapperName:="ConsultarLoteEventosResponse", WrapperNamespace:="http://www.esocial.gov.br/servicos/empregador/lote/eventos/envio/consulta/retornoProcessam"& _ 
+        "ento/v1_1_0", IsWrapped:=true)>  _
+Partial Public Class ConsultarLoteEventosResponse
+    
+    <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://www.esocial.gov.br/servicos/empregador/lote/eventos/envio/consulta/retornoProcessam"& _ 
+        "ento/v1_1_0", Order:=0)>  _
+    Public ConsultarLoteEventosResult As System.Xml.Linq.XElement
+End Class
+
+<System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
+Partial Public Class ServicoConsultarLoteEventosClient
+    Inherits System.ServiceModel.ClientBase(Of RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos)
+    Implements RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos
+    
+    Public Sub New()
+        MyBase.New
+    End Sub
+    
+    <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
+    Function RalvaNia_WsConsultarLoteEventos_ServicoConsultarLoteEventos_ConsultarLoteEventos(ByVal request As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest) As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse Implements RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos.ConsultarLoteEventos
+        Return MyBase.Channel.ConsultarLoteEventos(request)
+    End Function
+    
+    Public Function ConsultarLoteEventos(ByVal consulta As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
+        Dim inValue As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest = New RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest()
+        inValue.consulta = consulta
+        Dim retVal As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse = CType(Me,RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos).ConsultarLoteEventos(inValue)
+        Return retVal.ConsultarLoteEventosResult
+    End Function
+    
+    <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
+    Function RalvaNia_WsConsultarLoteEventos_ServicoConsultarLoteEventos_ConsultarLoteEventosAsync(ByVal request As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest) As System.Threading.Tasks.Task(Of RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse) Implements RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos.ConsultarLoteEventosAsync
+        Return MyBase.Channel.ConsultarLoteEventosAsync(request)
+    End Function
+End Class
 End Namespace
