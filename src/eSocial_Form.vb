@@ -66,7 +66,7 @@ FROM esocial.esocial_s2210 e
 LEFT JOIN public.funcionarios f ON f.codfuncionario = e.funcionario_id
 LEFT JOIN esocial.esocial_envelope_s2210 env ON env.s2210_id = e.id
 WHERE env.s2210_id ISNULL OR 
-(env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2210 GROUP BY codfuncionario)
+(env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2210 GROUP BY s2210_id)
 AND NOT env.codstatus BETWEEN 200 AND 299)
 GROUP BY f.codfirma
 
@@ -88,7 +88,7 @@ FROM esocial.esocial_s2221 e
 LEFT JOIN public.funcionarios f ON f.codfuncionario = e.funcionario_id
 LEFT JOIN esocial.esocial_envelope_s2221 env ON env.s2221_id = e.id
 WHERE env.s2221_id ISNULL OR 
-(env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2221 GROUP BY codfuncionario)
+(env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2221 GROUP BY s2221_id)
 AND NOT env.codstatus BETWEEN 200 AND 299)
 GROUP BY f.codfirma
 

@@ -2,38 +2,6 @@
 Public Class RelatorioTests
     Inherits Banco
 
-    Private n As Integer
-
-    ''' <summary>
-    ''' One event of a new worker (or standalone person) named nome, of company (or operator) dono,
-    ''' dated quando (an ASO of type 1), with one envelope per status in sts, the last one the
-    ''' latest, processed on quando.
-    ''' </summary>
-    Private Sub Ev(tipo As String, nome As String, dono As Object, quando As Date, ParamArray sts() As Integer)
-        Dim t = {
-            ({"2210", "INSERT INTO esocial.esocial_s2210 (id, funcionario_id, dtacid) VALUES (:p1, :p1, :p3)", "s2210", "s2210_id"}),
-            ({"2221", "INSERT INTO esocial.esocial_s2221 (id, funcionario_id, dtexame) VALUES (:p1, :p1, :p3)", "s2221", "s2221_id"}),
-            ({"2220", "INSERT INTO asos (codaso, codpaciente, codfirma, codtpaso, data, finalizado) VALUES (:p1, :p1, :p2, :p4, :p3, :p3)", "s2220", "codaso"}),
-            ({"2240", "INSERT INTO esocial.esocial_s2240 (codigo, codfuncionario, infoexprisco_dtinicondicao) VALUES (:p1, :p1, :p3)", "s2240", "codigo_esocial_s2240"}),
-            ({"a2220", "INSERT INTO eventos_avulsos.s2220 (codigo, codigo_pessoa, tipoaso, dtaso) VALUES (:p1, :p1, :p4, :p3)", "s2220_avulso", "cods2220"}),
-            ({"a2240", "INSERT INTO eventos_avulsos.s2240 (codigo, codigo_pessoa, dtinicondicao) VALUES (:p1, :p1, :p3)", "s2240_avulso", "cods2240"})
-        }.First(Function(x) x(0) = tipo)
-        n += 1
-        Dim ev = n
-        If tipo.StartsWith("a") Then
-            Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, codoperador) VALUES (:p1, :p2, :p3)", ev, nome, dono)
-        Else
-            Sql("INSERT INTO pacientes (codpaci, nome) VALUES (:p1, :p2)", ev, nome)
-            Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma) VALUES (:p1, :p1, :p2)", ev, dono)
-        End If
-        Sql(t(1), ev, dono, quando, 1)
-        For Each s In sts
-            n += 1
-            Sql("INSERT INTO esocial.esocial_envelope (codigo, processamento_datahora) VALUES (:p1, :p2)", n, quando)
-            Sql("INSERT INTO esocial.esocial_envelope_" & t(2) & " (codigo, codigo_envelope, " & t(3) & ", codstatus) VALUES (:p1, :p1, :p2, :p3)", n, ev, s)
-        Next
-    End Sub
-
     Public Sub New()
         Sql("INSERT INTO firmas (codfirma, nome, ativo) VALUES (:p1, :p2, :p5), (:p3, :p4, :p5)", 1, "ALFA", 2, "BETA", True)
         Sql("INSERT INTO tpaso (codtpaso, nome) VALUES (:p1, :p2)", 1, "ASO")
