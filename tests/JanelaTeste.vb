@@ -107,4 +107,128 @@ Public Class JanelaTeste
             Assert.Empty(d.Textos)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Grade_SelecionaTodosTextoDaCelulaEHistorico()
+        Ev("2221", "ZE", 1, #3/1/2026#, 401)
+        Sql("UPDATE esocial.esocial_envelope_s2221 SET ocorrencias = 'Erro 123', evento_xml = '<x/>'")
+        Ev("2240", "ZECA", 1, #3/1/2026#)
+        Using d As New Dialogos, f = Abre(1)
+            f.cbFirmas.SelectedValue = 1
+            f.btFiltro.PerformClick()
+            f.ckSelecionaTodos.Checked = False
+            Assert.All(f.DGV1.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.False(CBool(r.Cells(f.seleciona_cln.Index).Value)))
+            f.ckSelecionaTodos.Checked = True
+            Assert.All(f.DGV1.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.True(CBool(r.Cells(f.seleciona_cln.Index).Value)))
+
+            Dim vistos As New List(Of String)
+            d.Ao = Sub(x)
+                       If TypeOf x Is Descricao_Form Then vistos.Add(x.Text.Split("|"c)(1).Trim() & ": " & CType(x, Descricao_Form).DescricaoTextBox.Text)
+                       If TypeOf x Is Historico Then vistos.Add(CType(x, Historico).InfoLabel.Text.Replace(vbCrLf, " ") & ": " & CType(x, Historico).Dgv.Rows(0).Cells(CType(x, Historico).Column7.Index).Value)
+                   End Sub
+            Dim clica = Sub(coluna As Integer) f.DGV1.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.DGV1, {New DataGridViewCellEventArgs(coluna, 0)})
+            clica(f.obs_cln.Index)
+            clica(f.status_cln.Index)
+            f.DGV1.CurrentCell = f.DGV1.Rows(0).Cells(f.funcionario_cln.Index)
+            f.BtHistorico.PerformClick()
+            Assert.Equal({"OBSERVAÇÃO: Erro 123", "STATUS: Em processamento.", "Funcionário: ZE Evento: 2221 Codigo: 1: <x/>"}, vistos)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Under MONO_IOMAP, Mono's File.Exists looks a "C:\..." path up by its literal name while its
+    ''' other calls map it to C:/...; a link under the literal name lets File.Exists see the mapped file.
+    ''' </summary>
+    Private Shared Sub Liga(mapeado As String)
+        symlink(Path.GetFullPath(mapeado), mapeado.Replace("/", "\"))
+    End Sub
+
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Shared Function symlink(alvo As String, nome As String) As Integer
+    End Function
+
+    <Fact>
+    Public Sub Abrir_LogoSoQuandoFaltaOuMaisAntigo()
+        Sql("INSERT INTO documentos_sistema VALUES ('LOGO', 'logo-teste.png', :p1, :p2)", New Byte() {1, 2}, Now.AddDays(-1))
+        Using d As New Dialogos
+            Abre(1).Dispose()
+            Dim pasta = Directory.GetDirectories("C:/Recursos").Single()
+            Liga(pasta)
+            Sql("UPDATE documentos_sistema SET arquivo = :p1", New Byte() {3})
+            Abre(1).Dispose()
+            Assert.Equal(New Byte() {1, 2}, File.ReadAllBytes(pasta & "/logo-teste.png"))
+            Sql("UPDATE documentos_sistema SET data_inclusao = :p1", Now.AddDays(1))
+            Abre(1).Dispose()
+            Assert.Equal(New Byte() {3}, File.ReadAllBytes(pasta & "/logo-teste.png"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Certificado_PadraoDoBancoPastaEMostraEsconde()
+        Sql("UPDATE esocial.esocial_parametros SET valor = '12345678000195' WHERE parametro = 'ideTransmissor_nrInsc'")
+        Sql("UPDATE empresa SET local_esocial = '/tmp/xml'")
+        Using d As New Dialogos, f = Abre(1)
+            Assert.True(f.rbProducaoRestrita.Checked AndAlso f.rbCNPJ.Checked)
+            Assert.Equal("12345678000195", f.maskCnpjCpf.Text)
+            Assert.Equal("/tmp/xml", f.txtLocaleSocial.Text)
+            Assert.Contains("EMPRESA TESTE:12345678000195", f.cbCertificado.Text)
+            Assert.False(f.GroupBox2.Visible)
+            f.BtHideShowCert.PerformClick()
+            Assert.True(f.GroupBox2.Visible)
+            Assert.Equal("Esconder Certificado", f.BtHideShowCert.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Certificado_UsuarioAppGravaELeConfiguracao()
+        Using d As New Dialogos
+            Using f = Abre(2)
+                Assert.True(f.rbProducaoRestrita.Checked AndAlso f.rbCNPJ.Checked)
+                f.AlterarCertificadoButton.PerformClick()
+                Assert.False(f.GroupBox1.Enabled)
+                f.rbProducao.Checked = True
+                f.maskCnpjCpf.Text = "98765432000198"
+                f.txtLocaleSocial.Text = "/tmp/xml"
+                f.AlterarCertificadoButton.PerformClick()
+                Assert.True(f.GroupBox1.Enabled)
+            End Using
+            Dim ini = Directory.GetFiles("C:/Recursos", "*.ini", SearchOption.AllDirectories).Single()
+            Assert.Equal("/tmp/xml|1||1|98765432000198|", File.ReadAllText(ini).Trim())
+            File.WriteAllText(ini, "/tmp/xml2|1|" & Serial & "|2|12345678901|")
+            Liga(ini)
+            Using f = Abre(2)
+                Assert.True(f.rbProducao.Checked AndAlso f.rbCPF.Checked)
+                Assert.Equal("/tmp/xml2", f.txtLocaleSocial.Text)
+                Assert.Equal("12345678901", f.maskCnpjCpf.Text)
+                Assert.Contains("EMPRESA TESTE", f.cbCertificado.Text)
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Two S-2221 of company 1 (it signs): ZE's, ready, and ZECA's, whose worker has no matricula.</summary>
+    Private Shared Sub Toxicologicos()
+        Sql("UPDATE firmas SET cgccpfcnpj = '1', tipoxml = 'C' WHERE codfirma = 1")
+        Sql("INSERT INTO pacientes (codpaci, nome, cic) VALUES (1, 'ZE', '12345678909'), (2, 'ZECA', '98765432100')")
+        Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula, codigo_categoria_trabalhador) VALUES (1, 1, 1, 'M1', 101), (2, 2, 1, NULL, 101)")
+        Sql("INSERT INTO esocial.esocial_s2221 (id, funcionario_id, nrrecibo, dtexame, cnpjlab, codseqexame, nmmed) VALUES (1, 1, '', :p1, '11222333000181', 'AB123456789', 'Ana'), (2, 2, '', :p1, '11222333000181', 'AB123456780', 'Ana')", #2/3/2026#)
+    End Sub
+
+    <Fact>
+    Public Sub Preparar_EmpresaMarcaLinhasECancelar()
+        Toxicologicos()
+        Using d As New Dialogos, f = Abre(1)
+            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
+            f.cbFirmas.SelectedValue = 1
+            f.btFiltro.PerformClick()
+            f.btPreparar.PerformClick()
+            Assert.Equal("2221 ZE Aguardando Envio.|2221 ZECA Erro.", Grade(f))
+            Assert.Equal("Evento 2221 (Toxicológico) aceita somente matrícula. Preencha a matrícula.", f.DGV1.Rows.Cast(Of DataGridViewRow).Single(Function(r) r.Cells(f.status_cln.Index).Value = "Erro.").Cells(f.obs_cln.Index).Value)
+            Assert.Equal({"Arquivo(s) com erro(s)." & vbCrLf & "Será encaminhado somente os corretos.", "Eventos prontos para serem enviados."}, d.Textos)
+            Assert.True(f.btEnviar.Enabled AndAlso Not f.btPreparar.Enabled)
+            Assert.Equal(2, f.PB1.Value)
+            Assert.False(f.PnAguarde.Visible)
+            f.btCancelar.PerformClick()
+            Assert.True(f.btPreparar.Enabled AndAlso Not f.btEnviar.Enabled)
+        End Using
+    End Sub
 End Class
