@@ -498,12 +498,10 @@ CREATE TABLE esocial.esocial_envelope_eventos_s3000 (
     PRIMARY KEY (codigo_envelope_eventos, codigo_s3000)
 );
 
--- Standalone (eventos_avulsos) event rows. The 2210 insert writes s2210_id, while the update,
--- the grid and the lot query read cods2210; both columns are named by the code.
+-- Standalone (eventos_avulsos) event rows.
 CREATE TABLE esocial.esocial_envelope_s2210_avulso (
     codigo            serial PRIMARY KEY,
     codigo_envelope   integer,
-    s2210_id          integer,
     cods2210          integer,
     id                text,
     evento_xml        text,

@@ -543,7 +543,7 @@ WHERE e.codigo_esocial_s2240 = s2240.codigo AND evt.id = :id;"
   esocial.esocial_envelope_s2210_avulso
 (
   codigo_envelope,
-  s2210_id,
+  cods2210,
   id,
   evento_xml
 )

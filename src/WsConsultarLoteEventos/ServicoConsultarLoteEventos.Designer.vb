@@ -58,7 +58,7 @@ Partial Public Class ServicoConsultarLoteEventosClient
     Public Function ConsultarLoteEventos(ByVal consulta As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
         Dim inValue As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest = New RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosRequest()
         inValue.consulta = consulta
-        Dim retVal As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse = CType(Me,RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos).ConsultarLoteEventos(inValue)
+        Dim retVal As RalvaNia.WsConsultarLoteEventos.ConsultarLoteEventosResponse = ChamadaServico.SemContexto(Function() CType(Me,RalvaNia.WsConsultarLoteEventos.ServicoConsultarLoteEventos).ConsultarLoteEventos(inValue))
         Return retVal.ConsultarLoteEventosResult
     End Function
     

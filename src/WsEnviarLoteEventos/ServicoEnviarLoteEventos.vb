@@ -47,7 +47,7 @@ Partial Public Class ServicoEnviarLoteEventosClient
     Public Function EnviarLoteEventos(ByVal loteEventos As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
         Dim inValue As RalvaNia.WsEnviarLoteEventos.EnviarLoteEventosRequest = New RalvaNia.WsEnviarLoteEventos.EnviarLoteEventosRequest()
         inValue.loteEventos = loteEventos
-        Dim retVal As RalvaNia.WsEnviarLoteEventos.EnviarLoteEventosResponse = CType(Me,RalvaNia.WsEnviarLoteEventos.ServicoEnviarLoteEventos).EnviarLoteEventos(inValue)
+        Dim retVal As RalvaNia.WsEnviarLoteEventos.EnviarLoteEventosResponse = ChamadaServico.SemContexto(Function() CType(Me,RalvaNia.WsEnviarLoteEventos.ServicoEnviarLoteEventos).EnviarLoteEventos(inValue))
         Return retVal.EnviarLoteEventosResult
     End Function
 End Class

@@ -52,7 +52,7 @@ Partial Public Class ServicoConsultarLoteEventosClient
     Public Function ConsultarLoteEventos(ByVal consulta As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
         Dim inValue As RalvaNia.WsPrConsultarLoteEventos.ConsultarLoteEventosRequest = New RalvaNia.WsPrConsultarLoteEventos.ConsultarLoteEventosRequest()
         inValue.consulta = consulta
-        Dim retVal As RalvaNia.WsPrConsultarLoteEventos.ConsultarLoteEventosResponse = CType(Me,RalvaNia.WsPrConsultarLoteEventos.ServicoConsultarLoteEventos).ConsultarLoteEventos(inValue)
+        Dim retVal As RalvaNia.WsPrConsultarLoteEventos.ConsultarLoteEventosResponse = ChamadaServico.SemContexto(Function() CType(Me,RalvaNia.WsPrConsultarLoteEventos.ServicoConsultarLoteEventos).ConsultarLoteEventos(inValue))
         Return retVal.ConsultarLoteEventosResult
     End Function
 End Class

@@ -47,7 +47,7 @@ Partial Public Class ServicoEnviarLoteEventosClient
     Public Function EnviarLoteEventos(ByVal loteEventos As System.Xml.Linq.XElement) As System.Xml.Linq.XElement
         Dim inValue As RalvaNia.WsPrEnviarLoteEventos.EnviarLoteEventosRequest = New RalvaNia.WsPrEnviarLoteEventos.EnviarLoteEventosRequest()
         inValue.loteEventos = loteEventos
-        Dim retVal As RalvaNia.WsPrEnviarLoteEventos.EnviarLoteEventosResponse = CType(Me,RalvaNia.WsPrEnviarLoteEventos.ServicoEnviarLoteEventos).EnviarLoteEventos(inValue)
+        Dim retVal As RalvaNia.WsPrEnviarLoteEventos.EnviarLoteEventosResponse = ChamadaServico.SemContexto(Function() CType(Me,RalvaNia.WsPrEnviarLoteEventos.ServicoEnviarLoteEventos).EnviarLoteEventos(inValue))
         Return retVal.EnviarLoteEventosResult
     End Function
 End Class
