@@ -84,10 +84,10 @@ CREATE TABLE public.firmas (
     tipoxml                 char(1),
     envioxml                char(1),
     emailesocial            text,
-    enviareventoempresa     boolean,
-    enviareventofuncionario boolean,
-    enviarreciboempresa     boolean,
-    enviarrecibofuncionario boolean,
+    enviareventoempresa     boolean DEFAULT FALSE,
+    enviareventofuncionario boolean DEFAULT FALSE,
+    enviarreciboempresa     boolean DEFAULT FALSE,
+    enviarrecibofuncionario boolean DEFAULT FALSE,
     codarquivo              integer
 );
 
@@ -95,7 +95,7 @@ CREATE TABLE public.pacientes (
     codpaci integer PRIMARY KEY,
     nome    text,
     cic     text,
-    email   text
+    email   text DEFAULT ''
 );
 
 CREATE TABLE public.firmas_setor_funcao (

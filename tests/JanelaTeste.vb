@@ -209,7 +209,7 @@ Public Class JanelaTeste
     Private Shared Sub Toxicologicos()
         Sql("UPDATE firmas SET cgccpfcnpj = '1', tipoxml = 'C' WHERE codfirma = 1")
         Sql("INSERT INTO pacientes (codpaci, nome, cic) VALUES (1, 'ZE', '12345678909'), (2, 'ZECA', '98765432100')")
-        Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula, codigo_categoria_trabalhador) VALUES (1, 1, 1, 'M1', 101), (2, 2, 1, NULL, 101)")
+        Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma, matricula, codigo_categoria_trabalhador, resultado_aso_esocial, resultado_exame_esocial) VALUES (1, 1, 1, 'M1', 101, TRUE, TRUE), (2, 2, 1, NULL, 101, TRUE, TRUE)")
         Sql("INSERT INTO esocial.esocial_s2221 (id, funcionario_id, nrrecibo, dtexame, cnpjlab, codseqexame, nmmed) VALUES (1, 1, '', :p1, '11222333000181', 'AB123456789', 'Ana'), (2, 2, '', :p1, '11222333000181', 'AB123456780', 'Ana')", #2/3/2026#)
     End Sub
 
@@ -229,6 +229,101 @@ Public Class JanelaTeste
             Assert.False(f.PnAguarde.Visible)
             f.btCancelar.PerformClick()
             Assert.True(f.btPreparar.Enabled AndAlso Not f.btEnviar.Enabled)
+        End Using
+    End Sub
+
+    ''' <summary>A finished ASO of ZE (from Toxicologicos) with a performed exam and its doctor.</summary>
+    Private Shared Sub Aso()
+        Sql("INSERT INTO tpaso (codtpaso, nome, esocial) VALUES (1, 'ASO', 0)")
+        Sql("INSERT INTO tpexame (codtpexame, nome, esocial, esocial_obsproc) VALUES (1, 'Audiometria', 281, '')")
+        Sql("INSERT INTO medicos (codmedico, nome, crm, ufcrm) VALUES (1, 'Ana Souza', '12345', 'SP')")
+        Sql("INSERT INTO asos (codaso, codpaciente, codfirma, codfuncionario, codtpaso, codmedex, data, finalizado, apto, esocial) VALUES (1, 1, 1, 1, 1, 1, :p1, :p1, TRUE, '')", #2/3/2026#)
+        Sql("INSERT INTO corpoasos (codaso, codtpexame, data, realizado, resultado) VALUES (1, 1, :p1, TRUE, 1)", #2/3/2026#)
+    End Sub
+
+    <Theory>
+    <InlineData("C", "Eventos prontos para serem enviados. Informe a Empresa.")>
+    <InlineData("N", "Arquivo(s) criado(s) em ")>
+    Public Sub Preparar_EmpresaQueNaoAssinaOuQueEnvia(envioxml As String, aviso As String)
+        Toxicologicos()
+        Aso()
+        Sql("UPDATE firmas SET tipoxml = :p1, envioxml = :p2, emailesocial = 'rh@alfa.com.br', enviareventoempresa = TRUE WHERE codfirma = 1", If(envioxml = "C", "C", "N"), envioxml)
+        Sql("DELETE FROM esocial.esocial_s2221 WHERE id = 2")
+        Using d As New Dialogos, f = Abre(1)
+            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
+            f.cbFirmas.SelectedValue = 1
+            f.btFiltro.PerformClick()
+            f.btPreparar.PerformClick()
+            Assert.Equal("2220 ZE Aguardando Envio.|2221 ZE Aguardando Envio.", Grade(f))
+            Assert.StartsWith(aviso, d.Textos.Last())
+            Assert.False(f.btEnviar.Enabled)
+            If envioxml = "C" Then
+                Assert.Equal(True, Sql("SELECT pronto FROM esocial.esocial_s2220_pronto_envio WHERE codaso = 1"))
+                Assert.Equal(1, d.Textos.Count)
+            Else
+                Assert.Equal("rh@alfa.com.br", Sql("SELECT email FROM envioemail WHERE nrevento = 2220"))
+                Assert.Contains("Envio do evento 2221 por email, não foi configurado.", d.Textos)
+                Assert.Null(Sql("SELECT pronto FROM esocial.esocial_s2220_pronto_envio"))
+            End If
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Enviar_ConsultarLotesEImprimir()
+        Toxicologicos()
+        Using d As New Dialogos, f = Abre(1)
+            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
+            f.cbFirmas.SelectedValue = 1
+            f.btFiltro.PerformClick()
+            f.btPreparar.PerformClick()
+            d.Textos.Clear()
+            f.btEnviar.PerformClick()
+            Assert.StartsWith("Envelope(s) enviado(s):" & vbCrLf & vbCrLf & "Protocolo: ", Assert.Single(d.Textos))
+            Assert.Equal("2221 ZECA Não enviado.", Grade(f))
+            Assert.True(f.btPreparar.Enabled AndAlso Not f.btEnviar.Enabled)
+            f.rbProcessamento.Checked = True
+            Assert.Equal("2221 ZE Em processamento.", Grade(f))
+
+            d.Textos.Clear()
+            f.btConsultarLotes.PerformClick()
+            Dim protocolo = Sql("SELECT protocolo FROM esocial.esocial_envelope")
+            Assert.Equal({"Envio do evento 2221 por email, não foi configurado.", "1 Lote(s) Processado(s)." & vbCrLf & "  - " & protocolo & vbCrLf & "0 Lote(s) Não Processado(s)."}, d.Textos)
+            Assert.Equal("", Grade(f))
+            f.rbEnviados.Checked = True
+            Assert.StartsWith("Nr. Recibo: ", f.DGV1.Rows(0).Cells(f.obs_cln.Index).Value)
+            Assert.False(f.PnAguarde.Visible)
+
+            Dim relatorio As String = Nothing
+            d.Ao = Sub(x) relatorio = CType(x, Relatorio_Form).ComboBoxFirma.SelectedValue & " " & CType(x, Relatorio_Form).ComboBoxStatus.SelectedIndex
+            f.ButtonImprimir.PerformClick()
+            Assert.Equal("1 2", relatorio)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Avulsos_UsuarioAppListaPreparaEEnvia()
+        Sql("UPDATE firmas SET cgccpfcnpj = '1' WHERE codfirma = 1")
+        Sql("INSERT INTO eventos_avulsos.pessoas (codigo, nome, cpf, codoperador) VALUES (1, 'AVULSO', '12345678909', 2), (2, 'DE OUTRO', '98765432100', 1)")
+        Sql("INSERT INTO tpaso (codtpaso, nome, esocial) VALUES (1, 'ASO', 0)")
+        Sql("INSERT INTO medicos (codmedico, nome, crm, ufcrm) VALUES (1, 'Ana Souza', '12345', 'SP')")
+        Sql("INSERT INTO eventos_avulsos.s2220 (codigo, codigo_pessoa, nrrecibo, tpinsc, nrinsc, matricula, codcateg, tipoaso, dtaso, resaso, codigo_medico, resultado_aso, resultado_exame, codoperador, data_ultima_alteracao, modulo) VALUES (1, 1, '', 1, '12345678000195', 'M1', 101, 1, :p1, TRUE, 1, TRUE, TRUE, 2, now(), ''), (2, 2, '', 1, '12345678000195', 'M2', 101, 1, :p1, TRUE, 1, TRUE, TRUE, 1, now(), '')", #2/3/2026#)
+        Sql("INSERT INTO eventos_avulsos.s2220_exames VALUES (1, 1, :p1, 295, '', 0, 1)", #2/3/2026#)
+        Using d As New Dialogos, f = Abre(2)
+            f.AlterarCertificadoButton.PerformClick()
+            Dim c = Assinatura.EscolherCertificado(Serial)
+            f.cbCertificado.DataSource = New List(Of Object) From {New With {.Cert = c, .Key = Assinatura.LerDispositivo(c, ""), .Desc = c.SubjectName.Name}}
+            f.AlterarCertificadoButton.PerformClick()
+            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
+            f.cbFirmas.SelectedValue = 0
+            f.btFiltro.PerformClick()
+            Assert.Equal("2220 AVULSO Não enviado.", Grade(f))
+            d.Textos.Clear()
+            f.btPreparar.PerformClick()
+            Assert.Equal({"Eventos prontos para serem enviados."}, d.Textos)
+            f.btEnviar.PerformClick()
+            Assert.Equal(1L, Sql("SELECT count(*) FROM esocial.esocial_envelope_s2220_avulso WHERE cods2220 = 1"))
+            f.rbProcessamento.Checked = True
+            Assert.Equal("2220 AVULSO Em processamento.", Grade(f))
         End Using
     End Sub
 End Class
