@@ -19,6 +19,15 @@ Public Class JanelaTeste
         Return f
     End Function
 
+    ''' <summary>Opens the window for the operator, with the XML folder in the temporary folder, and filters the company.</summary>
+    Private Shared Function Filtra(operador As Integer, firma As Integer) As eSocial_Form
+        Dim f = Abre(operador)
+        f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
+        f.cbFirmas.SelectedValue = firma
+        f.btFiltro.PerformClick()
+        Return f
+    End Function
+
     Private Shared Function Empresas(f As eSocial_Form) As String
         Return String.Join("|", f.cbFirmas.Items.Cast(Of Object).Select(Function(x) x.Desc))
     End Function
@@ -88,9 +97,7 @@ Public Class JanelaTeste
         Ev("2221", "OUTRA", 2, #3/1/2026#)
         Exclusao(101, "P3000") : Exclusao(102, "M3000", 101) : Exclusao(103, "S3000", 201)
         Sql("INSERT INTO esoc_s1020 (codfirma, ativo, vencpcmso) VALUES (1, TRUE, :p1)", Today.AddDays(-1))
-        Using d As New Dialogos, f = Abre(1)
-            f.cbFirmas.SelectedValue = 1
-            f.btFiltro.PerformClick()
+        Using d As New Dialogos, f = Filtra(1, 1)
             Assert.Equal("2210 E2210 Em processamento.|2210 P2210 Não enviado.|2220 E2220 Em processamento.|2220 P2220 Não enviado.|2221 E2221 Em processamento.|2221 P2221 Não enviado.|2240 E2240 Em processamento.|2240 P2240 Não enviado.|3000 - 2220 P3000 Não enviado.", Grade(f))
             Assert.Equal("Situação: Credenciada", f.lblSituacao.Text)
             Assert.True(f.Label2.Visible AndAlso f.Label3.Visible)
@@ -113,9 +120,7 @@ Public Class JanelaTeste
         Ev("2221", "ZE", 1, #3/1/2026#, 401)
         Sql("UPDATE esocial.esocial_envelope_s2221 SET ocorrencias = 'Erro 123', evento_xml = '<x/>'")
         Ev("2240", "ZECA", 1, #3/1/2026#)
-        Using d As New Dialogos, f = Abre(1)
-            f.cbFirmas.SelectedValue = 1
-            f.btFiltro.PerformClick()
+        Using d As New Dialogos, f = Filtra(1, 1)
             f.ckSelecionaTodos.Checked = False
             Assert.All(f.DGV1.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.False(CBool(r.Cells(f.seleciona_cln.Index).Value)))
             f.ckSelecionaTodos.Checked = True
@@ -216,10 +221,7 @@ Public Class JanelaTeste
     <Fact>
     Public Sub Preparar_EmpresaMarcaLinhasECancelar()
         Toxicologicos()
-        Using d As New Dialogos, f = Abre(1)
-            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
-            f.cbFirmas.SelectedValue = 1
-            f.btFiltro.PerformClick()
+        Using d As New Dialogos, f = Filtra(1, 1)
             f.btPreparar.PerformClick()
             Assert.Equal("2221 ZE Aguardando Envio.|2221 ZECA Erro.", Grade(f))
             Assert.Equal("Evento 2221 (Toxicológico) aceita somente matrícula. Preencha a matrícula.", f.DGV1.Rows.Cast(Of DataGridViewRow).Single(Function(r) r.Cells(f.status_cln.Index).Value = "Erro.").Cells(f.obs_cln.Index).Value)
@@ -249,10 +251,7 @@ Public Class JanelaTeste
         Aso()
         Sql("UPDATE firmas SET tipoxml = :p1, envioxml = :p2, emailesocial = 'rh@alfa.com.br', enviareventoempresa = TRUE WHERE codfirma = 1", If(envioxml = "C", "C", "N"), envioxml)
         Sql("DELETE FROM esocial.esocial_s2221 WHERE id = 2")
-        Using d As New Dialogos, f = Abre(1)
-            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
-            f.cbFirmas.SelectedValue = 1
-            f.btFiltro.PerformClick()
+        Using d As New Dialogos, f = Filtra(1, 1)
             f.btPreparar.PerformClick()
             Assert.Equal("2220 ZE Aguardando Envio.|2221 ZE Aguardando Envio.", Grade(f))
             Assert.StartsWith(aviso, d.Textos.Last())
@@ -271,10 +270,7 @@ Public Class JanelaTeste
     <Fact>
     Public Sub Enviar_ConsultarLotesEImprimir()
         Toxicologicos()
-        Using d As New Dialogos, f = Abre(1)
-            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
-            f.cbFirmas.SelectedValue = 1
-            f.btFiltro.PerformClick()
+        Using d As New Dialogos, f = Filtra(1, 1)
             f.btPreparar.PerformClick()
             d.Textos.Clear()
             f.btEnviar.PerformClick()
@@ -308,15 +304,12 @@ Public Class JanelaTeste
         Sql("INSERT INTO medicos (codmedico, nome, crm, ufcrm) VALUES (1, 'Ana Souza', '12345', 'SP')")
         Sql("INSERT INTO eventos_avulsos.s2220 (codigo, codigo_pessoa, nrrecibo, tpinsc, nrinsc, matricula, codcateg, tipoaso, dtaso, resaso, codigo_medico, resultado_aso, resultado_exame, codoperador, data_ultima_alteracao, modulo) VALUES (1, 1, '', 1, '12345678000195', 'M1', 101, 1, :p1, TRUE, 1, TRUE, TRUE, 2, now(), ''), (2, 2, '', 1, '12345678000195', 'M2', 101, 1, :p1, TRUE, 1, TRUE, TRUE, 1, now(), '')", #2/3/2026#)
         Sql("INSERT INTO eventos_avulsos.s2220_exames VALUES (1, 1, :p1, 295, '', 0, 1)", #2/3/2026#)
-        Using d As New Dialogos, f = Abre(2)
+        Using d As New Dialogos, f = Filtra(2, 0)
+            Assert.Equal("2220 AVULSO Não enviado.", Grade(f))
             f.AlterarCertificadoButton.PerformClick()
             Dim c = Assinatura.EscolherCertificado(Serial)
             f.cbCertificado.DataSource = New List(Of Object) From {New With {.Cert = c, .Key = Assinatura.LerDispositivo(c, ""), .Desc = c.SubjectName.Name}}
             f.AlterarCertificadoButton.PerformClick()
-            f.txtLocaleSocial.Text = Path.Combine(Path.GetTempPath(), "ralvania_janela")
-            f.cbFirmas.SelectedValue = 0
-            f.btFiltro.PerformClick()
-            Assert.Equal("2220 AVULSO Não enviado.", Grade(f))
             d.Textos.Clear()
             f.btPreparar.PerformClick()
             Assert.Equal({"Eventos prontos para serem enviados."}, d.Textos)
