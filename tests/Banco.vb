@@ -83,6 +83,11 @@ Public MustInherit Class Banco
         Next
     End Sub
 
+    ''' <summary>Raises a grid's cell event (CellClick, CellDoubleClick) as the mouse does on that cell of the first row.</summary>
+    Protected Shared Sub Clica(grade As Windows.Forms.DataGridView, evento As String, coluna As Integer)
+        grade.GetType().GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grade, {New Windows.Forms.DataGridViewCellEventArgs(coluna, 0)})
+    End Sub
+
     ''' <summary>Writes the XSD resources as the window does when it opens (eSocial_Form.GravaXSD), for the builders to validate against.</summary>
     Protected Shared Sub GravaXsd()
         GetType(eSocial_Form).GetMethod("GravaXSD", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).

@@ -56,7 +56,7 @@ VALUES (1, 2, '', 1, '12345678000195', 'M1', 101, '2026-01-05', 1, 'Setor', 1, '
                 d.Ao = Sub(f) xml = CType(f, Descricao_Form).DescricaoTextBox.Text
                 h.Show()
                 h.Dgv.CurrentCell = linha.Cells(h.Column9.Index)
-                h.Dgv.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(h.Dgv, {New DataGridViewCellEventArgs(h.Column9.Index, 0)})
+                Clica(h.Dgv, "CellClick", h.Column9.Index)
                 Assert.Equal(c.Item4, xml)
             End Using
         Next

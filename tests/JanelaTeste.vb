@@ -131,9 +131,8 @@ Public Class JanelaTeste
                        If TypeOf x Is Descricao_Form Then vistos.Add(x.Text.Split("|"c)(1).Trim() & ": " & CType(x, Descricao_Form).DescricaoTextBox.Text)
                        If TypeOf x Is Historico Then vistos.Add(CType(x, Historico).InfoLabel.Text.Replace(vbCrLf, " ") & ": " & CType(x, Historico).Dgv.Rows(0).Cells(CType(x, Historico).Column7.Index).Value)
                    End Sub
-            Dim clica = Sub(coluna As Integer) f.DGV1.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.DGV1, {New DataGridViewCellEventArgs(coluna, 0)})
-            clica(f.obs_cln.Index)
-            clica(f.status_cln.Index)
+            Clica(f.DGV1, "CellClick", f.obs_cln.Index)
+            Clica(f.DGV1, "CellClick", f.status_cln.Index)
             f.DGV1.CurrentCell = f.DGV1.Rows(0).Cells(f.funcionario_cln.Index)
             f.BtHistorico.PerformClick()
             Assert.Equal({"OBSERVAÇÃO: Erro 123", "STATUS: Em processamento.", "Funcionário: ZE Evento: 2221 Codigo: 1: <x/>"}, vistos)
@@ -317,6 +316,31 @@ Public Class JanelaTeste
             Assert.Equal(1L, Sql("SELECT count(*) FROM esocial.esocial_envelope_s2220_avulso WHERE cods2220 = 1"))
             f.rbProcessamento.Checked = True
             Assert.Equal("2220 AVULSO Em processamento.", Grade(f))
+        End Using
+    End Sub
+
+    ''' <summary>The host's owner form: keeps what the grid asked it to open.</summary>
+    Public Class Dono
+        Inherits Form
+        Public ReadOnly Pedidos As New List(Of String)
+        Public Sub AbreS2221(Codigo As Integer)
+            Pedidos.Add("S2221 " & Codigo)
+        End Sub
+        Public Sub AbrePaciente(Codigo As Integer)
+            Pedidos.Add("Paciente " & Codigo)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DuploClique_PedeAoDonoQueAbraEventoOuPaciente()
+        Ev("2221", "ZE", 1, #3/1/2026#)
+        Using d As New Dialogos, dono As New Dono, f As New eSocial_Form(dono, Database.Conn, 1)
+            f.Show()
+            f.cbFirmas.SelectedValue = 1
+            f.btFiltro.PerformClick()
+            Clica(f.DGV1, "CellDoubleClick", f.EventoDisplayCln.Index)
+            Clica(f.DGV1, "CellDoubleClick", f.funcionario_cln.Index)
+            Assert.Equal({"S2221 1", "Paciente 1"}, dono.Pedidos)
         End Using
     End Sub
 End Class
