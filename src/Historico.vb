@@ -109,8 +109,7 @@ ORDER BY envio DESC;", Me._id)
     End Sub
 
     Private Sub Evento2240()
-        ' _id is matched against es.codfuncionario, so envelopes with no matching esocial_s2240
-        ' row are left out.
+        ' _id is the esocial_s2240 code; the envelopes of every S-2240 row of its employee are listed.
         Dim query = String.Format("SELECT 
   env.envio_datahora AS envio,
   env.processamento_datahora AS proc,
@@ -127,7 +126,7 @@ ORDER BY envio DESC;", Me._id)
 FROM esocial.esocial_envelope_s2240 e
 LEFT JOIN esocial.esocial_s2240 es ON es.codigo = e.codigo_esocial_s2240
 LEFT JOIN esocial.esocial_envelope env ON env.codigo = e.codigo_envelope
-WHERE es.codfuncionario = {0}
+WHERE es.codfuncionario = (SELECT codfuncionario FROM esocial.esocial_s2240 WHERE codigo = {0})
 ORDER BY envio DESC;", Me._id)
         Database.CarregaGrid(query, Me.Dgv, Database.Conn)
     End Sub

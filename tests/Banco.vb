@@ -63,7 +63,7 @@ Public MustInherit Class Banco
             ({"2210", "INSERT INTO esocial.esocial_s2210 (id, funcionario_id, dtacid) VALUES (:p1, :p1, :p3)", "s2210", "s2210_id"}),
             ({"2221", "INSERT INTO esocial.esocial_s2221 (id, funcionario_id, dtexame) VALUES (:p1, :p1, :p3)", "s2221", "s2221_id"}),
             ({"2220", "INSERT INTO asos (codaso, codpaciente, codfirma, codtpaso, data, finalizado) VALUES (:p1, :p1, :p2, :p4, :p3, :p3)", "s2220", "codaso"}),
-            ({"2240", "INSERT INTO esocial.esocial_s2240 (codigo, codfuncionario, infoexprisco_dtinicondicao) VALUES (:p1, :p1, :p3)", "s2240", "codigo_esocial_s2240"}),
+            ({"2240", "INSERT INTO esocial.esocial_s2240 (codigo, codfuncionario, infoexprisco_dtinicondicao) VALUES (:p5, :p1, :p3)", "s2240", "codigo_esocial_s2240"}),
             ({"a2220", "INSERT INTO eventos_avulsos.s2220 (codigo, codigo_pessoa, tipoaso, dtaso) VALUES (:p1, :p1, :p4, :p3)", "s2220_avulso", "cods2220"}),
             ({"a2240", "INSERT INTO eventos_avulsos.s2240 (codigo, codigo_pessoa, dtinicondicao) VALUES (:p1, :p1, :p3)", "s2240_avulso", "cods2240"})
         }.First(Function(x) x(0) = tipo)
@@ -75,11 +75,12 @@ Public MustInherit Class Banco
             Sql("INSERT INTO pacientes (codpaci, nome) VALUES (:p1, :p2)", ev, nome)
             Sql("INSERT INTO funcionarios (codfuncionario, codpaci, codfirma) VALUES (:p1, :p1, :p2)", ev, dono)
         End If
-        Sql(t(1), ev, dono, quando, 1)
+        Dim cod = If(tipo = "2240", ev + 100, ev) ' an S-2240 row's code is not its employee's
+        Sql(t(1), ev, dono, quando, 1, cod)
         For Each s In sts
             Contador += 1
             Sql("INSERT INTO esocial.esocial_envelope (codigo, processamento_datahora) VALUES (:p1, :p2)", Contador, quando)
-            Sql("INSERT INTO esocial.esocial_envelope_" & t(2) & " (codigo, codigo_envelope, " & t(3) & ", codstatus) VALUES (:p1, :p1, :p2, :p3)", Contador, ev, s)
+            Sql("INSERT INTO esocial.esocial_envelope_" & t(2) & " (codigo, codigo_envelope, " & t(3) & ", codstatus) VALUES (:p1, :p1, :p2, :p3)", Contador, cod, s)
         Next
     End Sub
 

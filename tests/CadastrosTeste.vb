@@ -47,7 +47,7 @@ VALUES (1, 2, '', 1, '12345678000195', 'M1', 101, '2026-01-05', 1, 'Setor', 1, '
         Sql("INSERT INTO esocial.esocial_envelope_s2240 (codigo, codigo_envelope, codigo_esocial_s2240, id, evento_xml) VALUES (1, 1, 5, 'ID4', '<d/>')")
         Sql("INSERT INTO esocial.esocial_envelope_eventos (codigo_envelope, id, evento_xml) VALUES (1, 'ID5', '<e/>')")
         Sql("INSERT INTO esocial.esocial_envelope_eventos_s3000 VALUES (1, 15)")
-        For Each c In {(2210, 11, "ID1", "<a/>"), (2220, 12, "ID2", "<b/>"), (2221, 13, "ID3", "<c/>"), (2240, 14, "ID4", "<d/>"), (3000, 15, "ID5", "<e/>")}
+        For Each c In {(2210, 11, "ID1", "<a/>"), (2220, 12, "ID2", "<b/>"), (2221, 13, "ID3", "<c/>"), (2240, 5, "ID4", "<d/>"), (3000, 15, "ID5", "<e/>")}
             Using h As New Historico(c.Item1, c.Item2), d As New Dialogos
                 Dim linha = Assert.Single(h.Dgv.Rows.Cast(Of DataGridViewRow))
                 Assert.Equal(c.Item3, linha.Cells(h.Column3.Index).Value)

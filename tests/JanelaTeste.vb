@@ -119,7 +119,8 @@ Public Class JanelaTeste
     Public Sub Grade_SelecionaTodosTextoDaCelulaEHistorico()
         Ev("2221", "ZE", 1, #3/1/2026#, 401)
         Sql("UPDATE esocial.esocial_envelope_s2221 SET ocorrencias = 'Erro 123', evento_xml = '<x/>'")
-        Ev("2240", "ZECA", 1, #3/1/2026#)
+        Ev("2240", "ZECA", 1, #3/1/2026#, 401)
+        Sql("UPDATE esocial.esocial_envelope_s2240 SET evento_xml = '<y/>'")
         Using d As New Dialogos, f = Filtra(1, 1)
             f.ckSelecionaTodos.Checked = False
             Assert.All(f.DGV1.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.False(CBool(r.Cells(f.seleciona_cln.Index).Value)))
@@ -133,9 +134,11 @@ Public Class JanelaTeste
                    End Sub
             Clica(f.DGV1, "CellClick", f.obs_cln.Index)
             Clica(f.DGV1, "CellClick", f.status_cln.Index)
-            f.DGV1.CurrentCell = f.DGV1.Rows(0).Cells(f.funcionario_cln.Index)
-            f.BtHistorico.PerformClick()
-            Assert.Equal({"OBSERVAÇÃO: Erro 123", "STATUS: Em processamento.", "Funcionário: ZE Evento: 2221 Codigo: 1: <x/>"}, vistos)
+            For Each r As DataGridViewRow In f.DGV1.Rows
+                f.DGV1.CurrentCell = r.Cells(f.funcionario_cln.Index)
+                f.BtHistorico.PerformClick()
+            Next
+            Assert.Equal({"OBSERVAÇÃO: Erro 123", "STATUS: Em processamento.", "Funcionário: ZE Evento: 2221 Codigo: 1: <x/>", "Funcionário: ZECA Evento: 2240 Codigo: 103: <y/>"}, vistos)
         End Using
     End Sub
 
