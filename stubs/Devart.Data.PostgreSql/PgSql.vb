@@ -405,11 +405,7 @@ Namespace Devart.Data.PostgreSql
         End Function
 
         Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
-            Dim dados = CType(Atual(ordinal), Byte())
-            If buffer Is Nothing Then Return dados.Length
-            Dim n = CInt(Math.Min(length, dados.Length - dataOffset))
-            Array.Copy(dados, dataOffset, buffer, bufferOffset, n)
-            Return n
+            Return Copia(CType(Atual(ordinal), Byte()), dataOffset, buffer, bufferOffset, length)
         End Function
 
         Public Overrides Function GetChar(ordinal As Integer) As Char
@@ -417,7 +413,11 @@ Namespace Devart.Data.PostgreSql
         End Function
 
         Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
-            Dim dados = CStr(Atual(ordinal)).ToCharArray()
+            Return Copia(CStr(Atual(ordinal)).ToCharArray(), dataOffset, buffer, bufferOffset, length)
+        End Function
+
+        ''' <summary>Copies up to length items from dataOffset into buffer; with no buffer, gives the whole length.</summary>
+        Private Shared Function Copia(Of T)(dados As T(), dataOffset As Long, buffer As T(), bufferOffset As Integer, length As Integer) As Long
             If buffer Is Nothing Then Return dados.Length
             Dim n = CInt(Math.Min(length, dados.Length - dataOffset))
             Array.Copy(dados, dataOffset, buffer, bufferOffset, n)
