@@ -110,8 +110,8 @@ Module Biblioteca
                     Throw New Exception(String.Format("Tamanho do CPF '{0}' inválido. Deve conter 11 dígitos.", nrInsc.Length))
             End If
             Dim sequenciaAtual As Integer = Parametro("eSocialS")
-            Dim hh As String = Format(Now, "yyyyMMddhh")
-            Dim Ano As String = Format(Now, "yyyyMMddhhmmss")
+            Dim hh As String = Format(Now, "yyyyMMddHH")
+            Dim Ano As String = Format(Now, "yyyyMMddHHmmss")
             If Parametro("eSocialH") = hh Then
                 sequenciaAtual += 1
             Else

@@ -38,7 +38,7 @@ Public Class DB
 
     Public Shared Sub DtpColocaHora(ByVal dtp As DateTimePicker)
         dtp.Format = DateTimePickerFormat.Custom
-        dtp.CustomFormat = "hh:mm"
+        dtp.CustomFormat = "HH:mm"
     End Sub
 
     Public Shared Function GetDtpHora(ByVal dtp As DateTimePicker) As Object

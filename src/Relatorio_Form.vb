@@ -232,7 +232,7 @@ FROM firmas WHERE ativo" & VarFirmasSql & " ORDER BY firma"
                 ' 2220
                 If RadioButtonTudo.Checked Then
 
-                    SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ') || p.nome as nome, 'Não enviado.' AS sts, '' AS dsc, 
+                    SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ', '') || p.nome as nome, 'Não enviado.' AS sts, '' AS dsc, 
 '' AS dtpro, a.codpaciente, 
 a.codfirma, TRIM(UPPER(firmas.nome)) ||
 CASE WHEN TRIM(firmas.cgc) = '' OR firmas.cgc ISNULL THEN '' ELSE ' - ' || TRIM(firmas.cgc) END ||
@@ -270,7 +270,7 @@ UNION ALL
 
                 ' += appends to the optional "not sent" part above. Status comes only from the
                 ' highest envelope codigo per ASO, so earlier attempts never show.
-                SQLEvt2220 += "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ') || p.nome as nome, e.dscstatus AS sts, 
+                SQLEvt2220 += "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ', '') || p.nome as nome, e.dscstatus AS sts, 
   CASE WHEN COALESCE(e.nrrecibo, '') = '' THEN '' ELSE 'Nr. Recibo: ' || e.nrrecibo END || COALESCE(e.ocorrencias, '') AS dsc, 
 env.processamento_datahora::VARCHAR AS dtpro, a.codpaciente, 
 a.codfirma, TRIM(UPPER(firmas.nome)) ||
@@ -306,7 +306,7 @@ AND env.codstatus > 299 AND env.codstatus <> 101" & whereEvt2240
 
                 whereEvt2210 += " AND env.codstatus = 101{0}"
 
-                SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ') || p.nome as nome, e.dscstatus AS sts, 
+                SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ', '') || p.nome as nome, e.dscstatus AS sts, 
   CASE WHEN COALESCE(e.nrrecibo, '') = '' THEN '' ELSE 'Nr. Recibo: ' || e.nrrecibo END || 
 COALESCE(e.ocorrencias, '') AS dsc, env.processamento_datahora::VARCHAR AS dtpro, a.codpaciente, 
 a.codfirma, TRIM(UPPER(firmas.nome)) ||
@@ -342,7 +342,7 @@ AND env.codstatus = 101" & whereEvt2240
 
                 whereEvt2210 += " AND env.codstatus BETWEEN 200 AND 299{0}"
 
-                SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ') || p.nome as nome, e.dscstatus AS sts, 
+                SQLEvt2220 = "SELECT a.codaso AS codigo, '2220' AS evento, COALESCE(t.nome || ' - ', '') || p.nome as nome, e.dscstatus AS sts, 
   CASE WHEN COALESCE(e.nrrecibo, '') = '' THEN '' ELSE 'Nr. Recibo: ' || e.nrrecibo END || 
 COALESCE(e.ocorrencias, '') AS dsc, env.processamento_datahora::VARCHAR AS dtpro, a.codpaciente, 
 a.codfirma, TRIM(UPPER(firmas.nome)) ||
@@ -485,7 +485,7 @@ UNION ALL
 SELECT 
   e.codigo AS codigo_evento,
   '2220' AS evento,
-  COALESCE(t.nome || ' - ') || p.nome as nome,
+  COALESCE(t.nome || ' - ', '') || p.nome as nome,
   COALESCE(env.dscstatus, 'Não enviado.') AS sts,
   CASE WHEN COALESCE(env.nrrecibo, '') = '' THEN '' ELSE 'Nr. Recibo: ' || env.nrrecibo END || 
   COALESCE(env.ocorrencias, '') AS dsc,

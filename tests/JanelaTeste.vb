@@ -95,6 +95,7 @@ Public Class JanelaTeste
             Ev(t, "S" & t, 1, #3/1/2026#, 401, 201)
         Next
         Ev("2221", "OUTRA", 2, #3/1/2026#)
+        Sql("UPDATE firmas SET situacao = 7 WHERE codfirma = 2") ' past the named situations
         Exclusao(101, "P3000") : Exclusao(102, "M3000", 101) : Exclusao(103, "S3000", 201)
         Sql("INSERT INTO esoc_s1020 (codfirma, ativo, vencpcmso) VALUES (1, TRUE, :p1)", Today.AddDays(-1))
         Using d As New Dialogos, f = Filtra(1, 1)
@@ -110,6 +111,11 @@ Public Class JanelaTeste
             Assert.Null(f.DGV1.DataSource)
             Assert.True(f.cbFirmas.Enabled)
             Assert.False(f.Label2.Visible OrElse f.Label3.Visible)
+            Assert.Equal("", f.lblSituacao.Text)
+            f.rbPendentes.Checked = True
+            f.cbFirmas.SelectedValue = 2
+            f.btFiltro.PerformClick()
+            Assert.Equal("2221 OUTRA Não enviado.", Grade(f))
             Assert.Equal("", f.lblSituacao.Text)
             Assert.Empty(d.Textos)
         End Using

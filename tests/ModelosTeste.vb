@@ -78,6 +78,17 @@ Public Class ModelosTeste
         Assert.Null(Await Esocial_s2221.GetItemAsync(t.Id))
     End Function
 
+    ' A time picker shows and gives back an afternoon hour as such.
+    <Fact>
+    Public Sub DtpHora_HoraDaTarde()
+        Using dtp As New Windows.Forms.DateTimePicker
+            dtp.CreateControl()
+            DB.DtpHora(dtp, #1/2/2026 3:30:00 PM#)
+            Assert.Equal("15:30", dtp.Text)
+            Assert.Equal(New TimeSpan(15, 30, 0), CDate(DB.GetDtpHora(dtp)).TimeOfDay)
+        End Using
+    End Sub
+
     <Fact>
     Public Async Function DocumentoSistema_GravaListaAnexoAlteraApaga() As Task
         Dim d As New DocumentoSistemaModel With {.Documento = "LOGO", .Nome = "logo.png", .Arquivo = {1, 2, 3}, .DataInclusao = #1/2/2026 10:00#}
@@ -89,6 +100,9 @@ Public Class ModelosTeste
         Assert.Equal({"a.txt", "logo.png"}, (Await DocumentoSistemaModel.GetListaAsync()).Select(Function(x) x.Nome))
         Dim item = Await DocumentoSistemaModel.GetItemAsync("LOGO")
         Assert.Null(item.Arquivo)
+        ' Renaming an item loaded without its file keeps the stored file.
+        item.Nome = "logo2.png"
+        Assert.Equal(1, Await item.UpdateAsync())
         Await item.GetAnexoAsync()
         Assert.Equal(New Byte() {1, 2, 3}, item.Arquivo)
 

@@ -27,6 +27,8 @@ Public Class RelatorioTests
         Ev("a2240", "A40", 7, mar)
         Ev("a2240", "E40a", 7, mar, 401)
         Ev("a2220", "B20", 8, mar, 201)
+        Ev("2220", "X20", 2, mar, 401)
+        Sql("UPDATE asos SET codtpaso = NULL WHERE codfirma = :p1", 2) ' an ASO of no type
     End Sub
 
     Private Shared Function Grade(f As Windows.Forms.Form, nome As String) As Windows.Forms.DataGridView
@@ -54,6 +56,7 @@ Public Class RelatorioTests
     <InlineData(9, False, 1, 1, False, "2210 M10|2221 M21")>
     <InlineData(9, False, 1, 2, False, "2210 S10|2220 ASO - S20|2240 S40")>
     <InlineData(9, False, 0, 2, False, "2220 ASO - S20p|2240 S40p")>
+    <InlineData(9, False, 2, 0, False, "2220 X20")>
     <InlineData(7, False, -1, 2, False, "2210 S10|2220 ASO - A20|2220 ASO - S20|2240 S40")>
     <InlineData(7, True, 0, 2, False, "2220 ASO - A20")>
     <InlineData(7, True, 0, 0, False, "2240 A40|2240 E40a")>

@@ -78,7 +78,7 @@ Namespace Controller
                     "Faturamento"
                 }
 
-                If situacao > 0 AndAlso situacao <= situacoes.Length Then
+                If situacao > 0 AndAlso situacao < situacoes.Length Then
                     form.lblSituacao.Text = "Situação: " + situacoes(situacao)
                 End If
 

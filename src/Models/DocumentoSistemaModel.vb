@@ -148,7 +148,7 @@ VALUES (
   public.documentos_sistema 
 SET 
   nome = :nome,
-  arquivo = :arquivo,
+  arquivo = COALESCE(:arquivo, arquivo),
   data_inclusao = :data_inclusao
 WHERE 
   documento = :documento
