@@ -7,7 +7,7 @@ Module Database
         End Using
     End Function
     Function AbreReader(Value As String, ByRef aConn As PgSqlConnection) As PgSqlDataReader
-        Using pg As New PgSqlCommand(Value, Conn)
+        Using pg As New PgSqlCommand(Value, aConn)
             Return pg.ExecuteReader()
         End Using
     End Function

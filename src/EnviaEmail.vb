@@ -141,12 +141,14 @@ WHERE e.id = '" & Replace(ID, "'", "''") & "'"
                 NomePaciente = Trim(rdP("nome"))
                 EmailPaciente = Trim(rdP("email"))
                 CPF = Trim(rdP("cic"))
-                Firma = Trim(rdP("firma"))
-                EmailEmpresa = Trim(rdP("emailfirma"))
-                empresa = CBool(rdP("enviareventoempresa"))
-                funcionario = CBool(rdP("enviareventofuncionario"))
-                empresarecibo = CBool(rdP("enviarreciboempresa"))
-                funcionariorecibo = CBool(rdP("enviarrecibofuncionario"))
+                ' With no company (LEFT JOIN) its columns are null: the names become empty strings
+                ' and the flags False.
+                Firma = Trim(rdP("firma").ToString)
+                EmailEmpresa = Trim(rdP("emailfirma").ToString)
+                empresa = CBool(DBNullToNothing(rdP("enviareventoempresa")))
+                funcionario = CBool(DBNullToNothing(rdP("enviareventofuncionario")))
+                empresarecibo = CBool(DBNullToNothing(rdP("enviarreciboempresa")))
+                funcionariorecibo = CBool(DBNullToNothing(rdP("enviarrecibofuncionario")))
                 ' For 2220 this is the exam code, for 2240 the S-2240 record code. These are the
                 ' keys EmailLigacao writes for each event.
                 codigo = CInt(rdP("codigo"))

@@ -21,7 +21,7 @@ Module Extensions
             Using streamWriter As TextWriter = New StreamWriter(memoryStream)
                 Dim xmlSerializer As New XmlSerializer(GetType(T))
                 xmlSerializer.Serialize(streamWriter, obj)
-                Return XElement.Parse(ASCIIEncoding.ASCII.GetString(memoryStream.ToArray()))
+                Return XElement.Parse(Encoding.UTF8.GetString(memoryStream.ToArray()))
             End Using
         End Using
     End Function

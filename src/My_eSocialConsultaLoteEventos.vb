@@ -8,8 +8,8 @@ Public Class My_eSocialConsultaLoteEventos
 
     ''' <summary>
     ''' Asks the service how the batch with this protocol was processed and stores the result.
-    ''' Returns True only when the batch status code is in 200..299. Any exception is shown in a
-    ''' message box instead of being thrown.
+    ''' Returns True only when the batch status code is in 200..299 and the result was stored. Any
+    ''' exception is shown in a message box instead of being thrown, and gives False.
     ''' </summary>
     Public Shared Function ConsultaLoteEventos(ByVal Protocolo As String, ByVal Certificado As Certificado) As Boolean
         Dim lSucesso As Boolean = False
@@ -67,8 +67,7 @@ Public Class My_eSocialConsultaLoteEventos
             }
 
             ' This judges only the batch status, not the individual events. For example, 201 gives
-            ' True and 300 gives False. The value is set here, so an exception thrown later leaves
-            ' it as computed.
+            ' True and 300 gives False. An exception thrown later turns it back to False.
             lSucesso = (logoEnvio.processamento_codstatus > 199 AndAlso logoEnvio.processamento_codstatus < 300)
             Dim sDescricaoRetorno = String.Empty
             sDescricaoRetorno &= "Status: "
@@ -156,6 +155,7 @@ Public Class My_eSocialConsultaLoteEventos
             logoEnvio.updateProcessamento()
 
         Catch ex As Exception
+            lSucesso = False
             MsgBox(ex.Message)
         End Try
         Return lSucesso

@@ -21,7 +21,7 @@ UNION ALL SELECT 's2240_avulso', codigo_envelope, id, codstatus, dscstatus, ocor
         Dim tag = New Dictionary(Of Integer, String) From {{2210, "evtCAT"}, {2220, "evtMonit"}, {2221, "evtToxic"}, {2240, "evtExpRisco"}, {3000, "evtExclusao"}}(evento)
         Dim doc As New XmlDocument()
         doc.LoadXml("<eSocial xmlns=""http://www.esocial.gov.br/schema/evt/" & tag & "/v_S_01_03_00""><" & tag & " Id=""ID1" & nrInsc & "2024010112000000" & codigo & """>" &
-                    "<ideEmpregador><tpInsc>1</tpInsc><nrInsc>" & nrInsc & "</nrInsc></ideEmpregador></" & tag & "></eSocial>")
+                    "<ideEmpregador><tpInsc>1</tpInsc><nrInsc>" & nrInsc & "</nrInsc></ideEmpregador><dscSetor>1ª Seção</dscSetor></" & tag & "></eSocial>")
         If assinado Then
             Dim cert = Assinatura.EscolherCertificado(Serial)
             Assinatura.AssinarXmlDocument(doc, cert, Assinatura.LerDispositivo(cert, ""))
@@ -48,6 +48,8 @@ UNION ALL SELECT 's2240_avulso', codigo_envelope, id, codstatus, dscstatus, ocor
 
         Dim protocolos = CStr(Sql("SELECT string_agg(protocolo, ';' ORDER BY codigo) FROM esocial.esocial_envelope WHERE envio_codstatus = :p1 AND processamento_codstatus = :p2", 201, 101)).Split(";"c)
         Assert.Equal(2, protocolos.Length)
+        ' The lot as sent keeps the events' text as it is.
+        Assert.Equal(2L, Sql("SELECT count(*) FROM esocial.esocial_envelope WHERE envio_xml LIKE :p1", "%<dscSetor>1ª Seção</dscSetor>%"))
         Assert.Contains("Protocolo: " & protocolos(0), Assert.Single(textos))
         Assert.Contains("Protocolo: " & protocolos(1), textos(0))
         Assert.Equal("s2210 2 101 Em processamento.;s2220 1 101 Em processamento.;s2240 1 101 Em processamento.",
@@ -86,6 +88,18 @@ VALUES (:p1, :p2, :p3, :p4, :p4, :p5, :p4)", 1, "Empresa", "empresa@teste.com.br
                      Sql("SELECT string_agg(concat_ws(' ', email, nrevento, evento_xml NOTNULL, mensagem LIKE :p1), ';' ORDER BY codigo) FROM public.envioemail", "%Recibo: 1.1.%"))
         Assert.Equal("1-10,2-10 3-20,4-20", Sql("SELECT (SELECT string_agg(codigo_email || '-' || codigo_aso, ',' ORDER BY codigo_email) FROM esocial.email_s2220) || ' ' ||
 (SELECT string_agg(codigo_email || '-' || codigo_esocial_s2240, ',' ORDER BY codigo_email) FROM esocial.email_s2240)"))
+    End Sub
+
+    <Fact>
+    Public Sub ConsultarExameSemEmpresaGuardaRecibo()
+        Sql("INSERT INTO public.pacientes VALUES (:p1, :p2, :p3, :p4)", 1, "Ana", "12345678909", "ana@teste.com.br")
+        Sql("INSERT INTO public.asos (codaso, codpaciente, esocial, alterado) VALUES (:p1, :p2, :p3, :p4)", 10, 1, "", True)
+        Enviar(2, False, Item(2220, 10, "11111111000001"))
+
+        Assert.True(Consultar(2, CStr(Sql("SELECT protocolo FROM esocial.esocial_envelope"))))
+
+        Assert.Equal(Sql("SELECT nrrecibo FROM " & Eventos), Sql("SELECT esocial FROM public.asos WHERE NOT alterado"))
+        Assert.Equal(0L, Sql("SELECT count(*) FROM public.envioemail"))
     End Sub
 
     <Fact>
