@@ -52,7 +52,7 @@ Friend Class Assinatura
             Next
             CspParam.KeyPassword = pwd
             ' Without a PIN the flags stay default, so the provider may show its own prompt.
-            CspParam.Flags = CspProviderFlags.UseDefaultKeyContainer Or CspProviderFlags.NoPrompt
+            CspParam.Flags = CspProviderFlags.NoPrompt
         End If
 
         CspParam.ProviderName = ObjRSA.CspKeyContainerInfo.ProviderName

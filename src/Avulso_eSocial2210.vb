@@ -8,10 +8,13 @@ Public Class Avulso_eSocial2210
 
     ''' <summary>
     ''' On any exception the transaction is rolled back, oDoc is cleared, the output file is deleted
-    ''' if it exists, and the exception is thrown again.
+    ''' if this build wrote it, and the exception is thrown again.
     ''' </summary>
     Public Async Function S2210(id As Integer, PathSalvaXML As String, AssinaXML As Boolean, Certificado As Certificado) As Task(Of Boolean)
 
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using scope As Devart.Data.PostgreSql.PgSqlTransaction = Database.Conn.BeginTransaction()
             Try
 
@@ -22,6 +25,7 @@ Public Class Avulso_eSocial2210
                 If IsNothing(P) Then Throw New Exception("Trabalhador da CAT não encontrado.")
 
                 PathSalvaXML = Path.Combine(PathSalvaXML, Cat.Nrinsc_emp, "S-2210-" & Format(Now, "yyyyMM") & "-env-esocial-evtCAT-" & P.Cpf & "-" & P.Nome & ".xml")
+                ArquivoAnterior = File.Exists(PathSalvaXML)
 
                 ' IDeSocial reduces NrInsc to the number the employer is identified by.
                 Dim NrInsc As String = Cat.Nrinsc_emp
@@ -55,7 +59,7 @@ Public Class Avulso_eSocial2210
             Catch ex As Exception
                 scope.Rollback()
                 oDoc = Nothing
-                If File.Exists(PathSalvaXML) Then
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then
                     File.Delete(PathSalvaXML)
                 End If
                 Throw

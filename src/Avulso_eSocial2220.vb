@@ -25,6 +25,9 @@ Public Class Avulso_eSocial2220
 
         Dim ret As Boolean = True
 
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using scope As PgSqlTransaction = Database.Conn.BeginTransaction()
             Try
 
@@ -42,6 +45,7 @@ Public Class Avulso_eSocial2220
 
                 ' This must run after GetEvtMonit, because that call sets CPF and Nome.
                 PathSalvaXML = Path.Combine(PathSalvaXML, S2220.NrInsc, "S-2220-" & Format(Now, "yyyyMM") & "-env-esocial-evtMonit-" & CPF & "-" & Nome & ".xml")
+                ArquivoAnterior = File.Exists(PathSalvaXML)
 
                 ' aMsg is checked only here, after the whole event is built, so the exception
                 ' lists every problem, one per line.
@@ -68,7 +72,7 @@ Public Class Avulso_eSocial2220
                 scope.Rollback()
                 oDoc = Nothing
                 ret = False
-                If File.Exists(PathSalvaXML) Then
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then
                     File.Delete(PathSalvaXML)
                 End If
                 Throw ex
@@ -124,9 +128,9 @@ Public Class Avulso_eSocial2220
         If String.IsNullOrWhiteSpace(S2220.Matricula) AndAlso S2220.CodCateg = 0 Then
             aMsg &= "-Preencha a Matricula ou a Categoria do Funcionario." & vbCrLf
         Else
-            ' VB string comparison treats Nothing as an empty string, so a missing registration
-            ' number is skipped here.
-            If S2220.Matricula <> "" Then evtMonit.ideVinculo.matricula = S2220.Matricula.Trim
+            ' VB's Trim and string comparison treat Nothing as an empty string, so a missing or
+            ' blank registration number is skipped here.
+            If Trim(S2220.Matricula) <> "" Then evtMonit.ideVinculo.matricula = S2220.Matricula.Trim
             If S2220.CodCateg <> 0 Then evtMonit.ideVinculo.codCateg = S2220.CodCateg
         End If
 

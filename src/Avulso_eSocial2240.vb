@@ -17,7 +17,8 @@ Public Class Avulso_eSocial2240
 
     ''' <summary>
     ''' Returns the schema validation result. On any exception the transaction is rolled back, oDoc
-    ''' is cleared, the output file is deleted if it exists, and the exception is thrown again.
+    ''' is cleared, the output file is deleted if this build wrote it, and the exception is thrown
+    ''' again.
     ''' </summary>
     Public Function GeraEvento(
                               ByVal CodigoExpRisco As Integer,
@@ -29,6 +30,9 @@ Public Class Avulso_eSocial2240
 
         Dim ret As Boolean = True
 
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using scope As PgSqlTransaction = Database.Conn.BeginTransaction()
             Try
 
@@ -48,6 +52,7 @@ Public Class Avulso_eSocial2240
                 ' goes in a subfolder named after the employer's registration number, and its name
                 ' carries the current year and month as six digits.
                 PathSalvaXML = Path.Combine(PathSalvaXML, S2240.NrInsc, "S-2240-" + Format(Now, "yyyyMM") + "-env-esocial-evtExpRisco-" & CPF & "-" & Nome & ".xml")
+                ArquivoAnterior = File.Exists(PathSalvaXML)
 
                 If aMsg <> "" Then Throw New Exception(aMsg)
 
@@ -74,7 +79,7 @@ Public Class Avulso_eSocial2240
                 ret = False
                 ' If the failure happened before the path was combined, PathSalvaXML still names
                 ' the base folder. File.Exists returns False for a folder, so nothing is deleted.
-                If File.Exists(PathSalvaXML) Then
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then
                     File.Delete(PathSalvaXML)
                 End If
                 Throw ex

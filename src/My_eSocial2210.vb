@@ -174,6 +174,9 @@ Public Class My_eSocial2210
     End Function
 
     Public Async Function S2210(id As Integer, PathSalvaXML As String, AssinaXML As Boolean, Certificado As Certificado) As Task(Of Boolean)
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Try
             Me.Certificado = Certificado
             ' This must run before GetDadosFuncionario, which reads Funcionario_id from this
@@ -183,6 +186,7 @@ Public Class My_eSocial2210
             Await GetDadosFuncionario()
 
             PathSalvaXML = Path.Combine(PathSalvaXML, nrInsc, "S-2210-" & Format(Now, "yyyyMM") & "-env-esocial-evtCAT-" & cpfTrab & "-" & nome & ".xml")
+            ArquivoAnterior = File.Exists(PathSalvaXML)
 
             Dim obj As New eSocial2210_2026_07_01.eSocial With {
                 .evtCAT = EvtCAT()
@@ -202,7 +206,7 @@ Public Class My_eSocial2210
             oDoc = Nothing
             ' A failed delete is ignored so that the original exception is the one rethrown.
             Try
-                If File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
             Catch ex2 As Exception
 
             End Try

@@ -72,10 +72,13 @@ WHERE c.codaso = " & Codigo_Aso
 
     ''' <summary>
     ''' Returns the schema validation result. Missing data raises an exception instead, after
-    ''' rolling back and deleting any file already at the output path.
+    ''' rolling back; a file that was already at the output path stays.
     ''' </summary>
     Shared Function S2220(ByVal Codigo_Aso As Integer, ByVal PathSalvaXML As String, ByVal AssinaXML As Boolean, ByVal Certificado As Certificado, Optional ByRef oDoc As Xml.XmlDocument = Nothing) As Boolean
         S2220 = True
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using oTr As PgSqlTransaction = Conn.BeginTransaction
             Try
                 Dim oesocial As New eSocial
@@ -154,7 +157,7 @@ WHERE c.codaso = " & Codigo_Aso
                                         .indResult = xExames("resultado"),
                                         .indResultSpecified = xASO("resultado_exame_esocial")
                                     }
-                                    If Not String.IsNullOrWhiteSpace(xExames("esocial_obsproc")) Then
+                                    If Not String.IsNullOrWhiteSpace(xExames("esocial_obsproc").ToString) Then
                                         xExame.obsProc = RemoverAcentos(xExames("esocial_obsproc").ToString)
                                     End If
                                     If Not IsDBNull(xExames("esocial")) Then
@@ -263,6 +266,7 @@ ORDER BY c.data, c.codaso LIMIT 1"
                         ' digits. Its name carries the generation year and month, the worker CPF
                         ' and the patient name.
                         PathSalvaXML = Path.Combine(PathSalvaXML, SoNro(xASO("cgc").ToString.Trim), "S-2220-" & Format(Now, "yyyyMM") & "-env-esocial-evtMonit-" & evtMonit.ideVinculo.cpfTrab & "-" & xASO("nomepaciente").ToString.Trim & ".xml")
+                        ArquivoAnterior = File.Exists(PathSalvaXML)
                     Else
                         ' With no ASO row, this message replaces everything and is raised below.
                         Msg = "Não foi possível criar Arquivo para o eSocial"
@@ -295,7 +299,7 @@ ORDER BY c.data, c.codaso LIMIT 1"
                 S2220 = False
                 ' If the failure came before the file name was appended, PathSalvaXML is still the
                 ' base folder. File.Exists is False for a folder, so nothing is deleted.
-                If File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
                 Throw ex
             End Try
         End Using

@@ -91,6 +91,9 @@ Public Class My_eSocial2221
     End Function
 
     Public Async Function S2221(id As Integer, PathSalvaXML As String, AssinaXML As Boolean, Certificado As Certificado) As Task(Of Boolean)
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Try
             Me.Certificado = Certificado
             ' This must run before GetDadosFuncionario, which reads Funcionario_id from this
@@ -102,6 +105,7 @@ Public Class My_eSocial2221
             ' The file goes under a folder named after the employer number. Two events for the
             ' same worker in the same month get the same file name.
             PathSalvaXML = Path.Combine(PathSalvaXML, nrInsc, "S-2221-" & Format(Now, "yyyyMM") & "-env-esocial-evtToxic-" & cpfTrab & "-" & nome & ".xml")
+            ArquivoAnterior = File.Exists(PathSalvaXML)
 
             Dim obj As New eSocial2221_2026_07_01.eSocial With {
                 .evtToxic = EvtToxic()
@@ -121,7 +125,7 @@ Public Class My_eSocial2221
             oDoc = Nothing
             ' A failed delete is ignored so that the original exception is the one rethrown.
             Try
-                If File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
             Catch ex2 As Exception
 
             End Try

@@ -108,7 +108,7 @@ WHERE
         retorno.tpAval = oDR("agnoc_tpaval")
         retorno.tpAvalSpecified = True
         retorno.epcEpi = New eSocialEvtExpRiscoInfoExpRiscoAgNocEpcEpi With {.utilizEPC = oDR("epcepi_utilizepc"), .utilizEPI = oDR("epcepi_utilizepi")}
-        If Not String.IsNullOrWhiteSpace(oDR("agnoc_dscagnoc")) Then
+        If Not String.IsNullOrWhiteSpace(oDR("agnoc_dscagnoc").ToString) Then
             retorno.dscAgNoc = RemoverAcentos(oDR("agnoc_dscagnoc"))
         End If
         ' Measured values are sent only when tpAval is 1. The tolerance limit is added just for
@@ -280,6 +280,9 @@ VALUES (
     ''' </summary>
     Public Shared Function S2240(ByVal Codigo As Integer, ByVal PathSalvaXML As String, ByVal AssinaXML As Boolean, ByVal Certificado As Certificado, Optional ByRef oDoc As XmlDocument = Nothing) As Boolean
         S2240 = True
+        ' A file already at the event's path is an earlier event's (same worker and month); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using oTrans = Conn.BeginTransaction()
             Try
                 ' This must run before the main row is read, so the event gets the refreshed
@@ -313,7 +316,7 @@ VALUES (
                         mEvento.ideVinculo = New T_ideVinculo_sst With {.cpfTrab = oDR("idevinculo_cpftrab")}
                         ' Only one of matricula and codCateg is sent; codCateg is used when there
                         ' is no registration number.
-                        If String.IsNullOrWhiteSpace(oDR("idevinculo_matricula")) Then
+                        If String.IsNullOrWhiteSpace(oDR("idevinculo_matricula").ToString) Then
                             mEvento.ideVinculo.codCateg = oDR("idevinculo_codcateg")
                         Else
                             mEvento.ideVinculo.matricula = oDR("idevinculo_matricula")
@@ -359,7 +362,7 @@ VALUES (
                             End If
                         End Using
                         ' obs is created only for non-blank text, so no empty element is emitted.
-                        If Not String.IsNullOrWhiteSpace(oDR("obs_obscompl")) Then
+                        If Not String.IsNullOrWhiteSpace(oDR("obs_obscompl").ToString) Then
                             mEvento.infoExpRisco.obs = New eSocialEvtExpRiscoInfoExpRiscoObs With {.obsCompl = RemoverAcentos(oDR("obs_obscompl"))}
                         End If
                         SQL = "SELECT fir.codarquivo, p.codpaci 
@@ -382,6 +385,7 @@ WHERE fun.codfuncionario = " & oDR("codfuncionario")
                             ' A run in March 2025 gives "S-2240-202503-...", so regenerating the
                             ' same worker in the same month reuses the same name.
                             PathSalvaXML = IO.Path.Combine(PathSalvaXML, oDR("ideempregador_nrinsc"), "S-2240-" & Format(Now, "yyyyMM") & "-env-esocial-evtExpRisco-" & mEvento.ideVinculo.cpfTrab & "-" & NomeFunc & ".xml")
+                            ArquivoAnterior = IO.File.Exists(PathSalvaXML)
                         End Using
                     Else
                         ' The error is raised only after the readers are closed, and it falls into
@@ -419,7 +423,7 @@ WHERE fun.codfuncionario = " & oDR("codfuncionario")
                 S2240 = False
                 ' Before the path is built, PathSalvaXML is still the base folder, and File.Exists
                 ' is False for a folder, so nothing is deleted for errors raised that early.
-                If IO.File.Exists(PathSalvaXML) Then IO.File.Delete(PathSalvaXML)
+                If Not ArquivoAnterior AndAlso IO.File.Exists(PathSalvaXML) Then IO.File.Delete(PathSalvaXML)
                 Throw ex
             End Try
         End Using

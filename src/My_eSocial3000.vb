@@ -68,6 +68,9 @@ WHERE l.codigo_s3000 = " & _Codigo
     Public Function GeraEvento(Codigo As Integer, PathSalvaXML As String, AssinaXML As Boolean, _Certificado As Certificado, Optional ByRef oDoc As XmlDocument = Nothing) As Boolean
         GeraEvento = True
 
+        ' A file already at the event's path is an earlier event's (same worker, month and receipt); a
+        ' failed build leaves it.
+        Dim ArquivoAnterior As Boolean
         Using Transaction As Devart.Data.PostgreSql.PgSqlTransaction = Database.Conn.BeginTransaction
             Try
                 Evento = S3000.GetEvento(Codigo)
@@ -81,7 +84,8 @@ WHERE l.codigo_s3000 = " & _Codigo
                 ' The receipt number in the name gives each cancelled event its own file within a
                 ' month.
                 PathSalvaXML = Path.Combine(PathSalvaXML, Evento.nrInsc, "S-3000-" & Format(Now, "yyyyMM") & "-env-esocial-evtExclusao-" & Evento.CPF & "-" & Evento.Nome & "-Recibo-" & Evento.nrRecEvt & ".xml")
-                ' This is checked after the path is set, so the catch block deletes any file
+                ArquivoAnterior = File.Exists(PathSalvaXML)
+                ' This is checked after the path is set; the catch block leaves a file that was
                 ' already at that path.
                 If aMsg <> "" Then Throw New Exception(aMsg)
 
@@ -103,7 +107,7 @@ WHERE l.codigo_s3000 = " & _Codigo
                 Transaction.Rollback()
                 oDoc = Nothing
                 GeraEvento = False
-                If File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
+                If Not ArquivoAnterior AndAlso File.Exists(PathSalvaXML) Then File.Delete(PathSalvaXML)
                 Throw ex
             End Try
         End Using

@@ -78,28 +78,42 @@ Public Class Eventos
         Return doc.GetElementsByTagName(elemento)(0)?.InnerText
     End Function
 
-    ''' <summary>The builder's message, no file left, and (when it has a transaction) the event id sequence rolled back.</summary>
+    Private ReadOnly Anteriores As New List(Of String)
+
+    ''' <summary>An earlier event's file at the name the next build of the same worker takes this month.</summary>
+    Private Sub Anterior(nome As String)
+        Dim arquivo = Path.Combine(Pasta, "12345678000195", nome)
+        Directory.CreateDirectory(Path.GetDirectoryName(arquivo))
+        File.WriteAllText(arquivo, "<anterior/>")
+        Anteriores.Add(arquivo)
+    End Sub
+
+    ''' <summary>The builder's message, no file left but the earlier ones, and (when it has a transaction) the event id sequence rolled back.</summary>
     Private Sub Falha(mensagem As String, ex As Exception, Optional desfeito As Boolean = True)
         Assert.Contains(mensagem, ex.Message)
-        Assert.False(Directory.Exists(Pasta) AndAlso Directory.EnumerateFiles(Pasta, "*", SearchOption.AllDirectories).Any())
+        Assert.Equal(Anteriores, If(Directory.Exists(Pasta), Directory.EnumerateFiles(Pasta, "*", SearchOption.AllDirectories), New String() {}))
         If desfeito Then Assert.Equal("0", Database.Parametro("eSocialS"))
     End Sub
 
     <Fact>
     Public Sub S2220_Empresa_Assinado()
         Aso(1, True, "", #2025-03-10#)
+        Dim antes = Format(Now, "yyyyMMddHH")
         Assert.True(My_eSocial2220.S2220(1, Pasta, True, New Certificado()))
         Dim xml = Arquivo("S-2220-" & Mes & "-env-esocial-evtMonit-12345678901-Jose da Silva.xml", True)
         Assert.Equal({"1", "0281", "1", "SP", "Carlos Lima"}, {"indRetif", "procRealizado", "ordExame", "ufCRM", "nmResp"}.Select(Function(e) Valor(xml, e)))
+        ' The Id carries the hour on the 24-hour clock: "ID" 1 12345678000000 yyyyMMddHHmmss 00001.
+        Assert.Contains(xml.GetElementsByTagName("evtMonit")(0).Attributes("Id").Value.Substring(17, 10), {antes, Format(Now, "yyyyMMddHH")})
     End Sub
 
     <Fact>
     Public Sub S2220_Empresa_Retificacao_SegundaAudiometria()
         Aso(1, True, "1.1.0000000000000000001", #2025-03-10#)
         Aso(2, True, "1.1.0000000000000000002", #2025-09-10#)
+        Sql("UPDATE tpexame SET esocial_obsproc = NULL")
         Assert.True(My_eSocial2220.S2220(2, Pasta, True, New Certificado()))
         Dim xml = Arquivo("S-2220-" & Mes & "-env-esocial-evtMonit-12345678901-Jose da Silva.xml", True)
-        Assert.Equal({"2", "1.1.0000000000000000002", "2"}, {"indRetif", "nrRecibo", "ordExame"}.Select(Function(e) Valor(xml, e)))
+        Assert.Equal({"2", "1.1.0000000000000000002", "2", Nothing}, {"indRetif", "nrRecibo", "ordExame", "obsProc"}.Select(Function(e) Valor(xml, e)))
     End Sub
 
     <Fact>
@@ -116,6 +130,7 @@ Public Class Eventos
     <Fact>
     Public Sub S2220_Empresa_SemExameRealizado_Falha()
         Aso(1, False, "", #2025-03-10#)
+        Anterior("S-2220-" & Mes & "-env-esocial-evtMonit-12345678901-Jose da Silva.xml")
         Falha("-Não existem exames realizados.", Assert.ThrowsAny(Of Exception)(Function() My_eSocial2220.S2220(1, Pasta, True, New Certificado())))
     End Sub
 
@@ -131,6 +146,7 @@ Public Class Eventos
     Public Async Function S2221_Empresa_SemMatricula_Falha() As Task
         Toxicologico()
         Sql("UPDATE funcionarios SET matricula = NULL")
+        Anterior("S-2221-" & Mes & "-env-esocial-evtToxic-12345678901-Jose da Silva.xml")
         Falha("Evento 2221 (Toxicológico) aceita somente matrícula.", Await Assert.ThrowsAnyAsync(Of Exception)(Function() New My_eSocial2221().S2221(1, Pasta, True, New Certificado())), False)
     End Function
 
@@ -140,6 +156,15 @@ Public Class Eventos
         Assert.True(My_eSocial2240.S2240(5, Pasta, True, New Certificado()))
         Dim xml = Arquivo("S-2240-" & Mes & "-env-esocial-evtExpRisco-12345678901-Jose da Silva.xml", True)
         Assert.Equal({"M001", "85.5", "S", "N", "CA 12345", "9", "CRFa", "MG"}, {"matricula", "intConc", "eficEpc", "eficEpi", "docAval", "ideOC", "dscOC", "ufOC"}.Select(Function(e) Valor(xml, e)))
+    End Sub
+
+    <Fact>
+    Public Sub S2240_Empresa_OpcionaisNulos()
+        S2240("CA 12345")
+        Sql("UPDATE esocial.esocial_s2240 SET idevinculo_matricula = NULL, obs_obscompl = NULL; UPDATE esocial.esocial_s2240_agnoc SET agnoc_dscagnoc = NULL")
+        Assert.True(My_eSocial2240.S2240(5, Pasta, True, New Certificado()))
+        Dim xml = Arquivo("S-2240-" & Mes & "-env-esocial-evtExpRisco-12345678901-Jose da Silva.xml", True)
+        Assert.Equal({Nothing, "101", Nothing, Nothing}, {"matricula", "codCateg", "dscAgNoc", "obs"}.Select(Function(e) Valor(xml, e)))
     End Sub
 
     <Fact>
@@ -192,6 +217,7 @@ Public Class Eventos
     <Fact>
     Public Sub S2220_Avulso_SemExame_Falha()
         AsoAvulso(False)
+        Anterior("S-2220-" & Mes & "-env-esocial-evtMonit-98765432100-Maria Souza.xml")
         Falha("-Não existem exames realizados.", Assert.ThrowsAny(Of Exception)(Function() New Avulso_eSocial2220().GeraEvento(1, Pasta, True, New Certificado(Serial, 2, 1, ""))))
     End Sub
 

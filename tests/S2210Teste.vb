@@ -84,7 +84,7 @@ Public Class S2210Teste
         Confere(Completa, Assina)
     End Function
 
-    ' No worker: a message and no file. A later error removes the file of an earlier build.
+    ' No worker: a message and no file. A later error leaves the file of an earlier build.
     <Fact>
     Public Async Function EmpresaFalhas() As Task
         Dim evento As New My_eSocial2210
@@ -97,7 +97,7 @@ Public Class S2210Teste
         Sql("UPDATE esocial.esocial_s2210 SET uf = :p1", "XX")
         Await Assert.ThrowsAnyAsync(Of ArgumentException)(Function() evento.S2210(id, Pasta, False, New Certificado()))
         Assert.Null(evento.oDoc)
-        Assert.False(File.Exists(Arquivo))
+        Assert.True(File.Exists(Arquivo))
     End Function
 
     ' No person, or neither registration number nor category: a message and no file; the category
