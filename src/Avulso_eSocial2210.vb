@@ -46,7 +46,7 @@ Public Class Avulso_eSocial2210
 
                 oDoc = SerializeToXmlDocument(eSocial, "http://www.esocial.gov.br/schema/evt/evtCAT/v_S_01_03_00")
 
-                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
                 Dim validar As New ValidarXML()
 

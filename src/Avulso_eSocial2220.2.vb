@@ -50,7 +50,7 @@ Public Class Avulso_eSocial2220
                                 "http://www.esocial.gov.br/schema/evt/evtMonit/v_S_01_03_00")
 
                 'Assinatura do arquivo
-                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
                 'Validar XML
                 Dim ValidarXML As New ValidarXML

@@ -59,7 +59,7 @@ Public Class Avulso_eSocial2220
 
                 'Início Assinatura XML 
                 If AssinaXML Then
-                    Call AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                    Call AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
                 End If
 
                 Dim validar As New ValidarXML()

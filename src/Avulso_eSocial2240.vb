@@ -64,7 +64,7 @@ Public Class Avulso_eSocial2240
 
                 'Início Assinatura XML 
                 If AssinaXML Then
-                    Call AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                    Call AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
                 End If
 
                 Dim validar As New ValidarXML()

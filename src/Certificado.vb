@@ -6,16 +6,16 @@ Public Class Certificado
     Public Property TpAmb As Int16
     Public Property TpInsc As String
     Public Property NrInsc As String
-    Public Property kl As X509Certificate2
+    Public Property Cert As X509Certificate2
     Public Property Key As RSACryptoServiceProvider
     Private Sub CarregaCertificado()
-        kl = Assinatura.EscolherCertificado(SerialNumber)
-        Key = Assinatura.LerDispositivo(kl, PIN)
+        Cert = Assinatura.EscolherCertificado(SerialNumber)
+        Key = Assinatura.LerDispositivo(Cert, PIN)
         ' The registration number is derived from the certificate only when none is stored. For
         ' example, a first subject part "CN=X:12345678000199" yields 14 digits, giving TpInsc "1".
         ' An 11-digit number gives "2".
-        If String.IsNullOrWhiteSpace(NrInsc) AndAlso kl IsNot Nothing Then
-            Dim Aux As String() = Split(kl.SubjectName.Name.Split(",")(0), ":")
+        If String.IsNullOrWhiteSpace(NrInsc) AndAlso Cert IsNot Nothing Then
+            Dim Aux As String() = Split(Cert.SubjectName.Name.Split(",")(0), ":")
             If Aux.Length > 1 Then
                 Dim NrIns As String = Biblioteca.SoNro(Aux(1))
                 If NrIns.Length > 11 Then
@@ -37,7 +37,7 @@ Public Class Certificado
             NrInsc = CStr(Database.vDados("valor", "esocial.esocial_parametros", "parametro = 'ideTransmissor_nrInsc'"))
             CarregaCertificado()
         Catch ex As Exception
-            kl = Nothing
+            Cert = Nothing
             Key = Nothing
             MessageBox.Show(ex.Message, "e-Social", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -51,7 +51,7 @@ Public Class Certificado
             NrInsc = _NrInsc
             CarregaCertificado()
         Catch ex As Exception
-            kl = Nothing
+            Cert = Nothing
             Key = Nothing
             MessageBox.Show(ex.Message, "e-Social", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -198,7 +198,7 @@ Public Class My_eSocial2210
 
             oDoc = Biblioteca.SerializeToXmlDocument(obj, "http://www.esocial.gov.br/schema/evt/evtCAT/v_S_01_03_00")
 
-            If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+            If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
             Dim oValidarXML As New ValidarXML
             Return oValidarXML.ValidarXmlDocument(oDoc, PathSalvaXML, XSD, AssinaXML)

@@ -285,7 +285,7 @@ ORDER BY c.data, c.codaso LIMIT 1"
                 ' Signing happens before validation, so the validated document includes the
                 ' signature.
                 If AssinaXML Then
-                    AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                    AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
                 End If
                 Dim Valida As New ValidarXML
                 S2220 = Valida.ValidarXmlDocument(oDoc, PathSalvaXML, "C:\Recursos\Quavetix\eSocial\XSD\evtMonit.xsd", AssinaXML)

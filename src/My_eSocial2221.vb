@@ -117,7 +117,7 @@ Public Class My_eSocial2221
 
             oDoc = Biblioteca.SerializeToXmlDocument(obj, "http://www.esocial.gov.br/schema/evt/evtToxic/v_S_01_03_00")
 
-            If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+            If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
             Dim oValidarXML As New ValidarXML
             Return oValidarXML.ValidarXmlDocument(oDoc, PathSalvaXML, $"C:\Recursos\Quavetix\eSocial\XSD\evtToxic.xsd", AssinaXML)

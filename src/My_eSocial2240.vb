@@ -408,7 +408,7 @@ WHERE fun.codfuncionario = " & oDR("codfuncionario")
 
                 ' Signing happens before validation because the validator is told whether a
                 ' signature is present.
-                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                If AssinaXML Then AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
                 Dim oV As New ValidarXML
                 S2240 = oV.ValidarXmlDocument(oDoc, PathSalvaXML, "C:\Recursos\Quavetix\eSocial\XSD\evtExpRisco.xsd", AssinaXML)

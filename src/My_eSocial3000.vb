@@ -95,7 +95,7 @@ WHERE l.codigo_s3000 = " & _Codigo
 
                 oDoc = Biblioteca.SerializeToXmlDocument(obj, "http://www.esocial.gov.br/schema/evt/evtExclusao/v_S_01_03_00")
 
-                If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.kl, Certificado.Key)
+                If AssinaXML Then Assinatura.AssinarXmlDocument(oDoc, Certificado.Cert, Certificado.Key)
 
                 Dim oValidarXML As New ValidarXML
                 ' A False result from validation still reaches Commit. Only an exception rolls

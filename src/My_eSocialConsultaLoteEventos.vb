@@ -15,7 +15,7 @@ Public Class My_eSocialConsultaLoteEventos
         Dim lSucesso As Boolean = False
         Try
             Dim Eventos As New List(Of envelopeEvento)
-            Dim _eSocial As New eSocialConsultaLoteEventos.eSocial, _consultaLoteEventos As New eSocialConsultaLoteEventos.al
+            Dim _eSocial As New eSocialConsultaLoteEventos.eSocial, _consultaLoteEventos As New eSocialConsultaLoteEventos.TConsultaLoteEventos
 
             '------------------- Criação do Objeto XML --------------------------- 
             _eSocial.consultaLoteEventos = _consultaLoteEventos
@@ -43,7 +43,7 @@ Public Class My_eSocialConsultaLoteEventos
             ' at run time.
             Using Servi
                 With Servi
-                    .ClientCredentials.ClientCertificate.Certificate = Certificado.kl
+                    .ClientCredentials.ClientCertificate.Certificate = Certificado.Cert
                     xmlServi = .ConsultarLoteEventos(oXML)
                     .Close()
                 End With

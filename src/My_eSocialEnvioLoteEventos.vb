@@ -88,7 +88,7 @@ Public Class My_eSocialEnvioLoteEventos
 
                 ' The transmitter comes from the certificate settings and the employer from the
                 ' documents, so the two can differ.
-                Dim _eSocial As New eSocialEnvioLoteEventos.eSocial With {.envioLoteEventos = New eSocialEnvioLoteEventos.am With {
+                Dim _eSocial As New eSocialEnvioLoteEventos.eSocial With {.envioLoteEventos = New eSocialEnvioLoteEventos.TEnvioLoteEventos With {
                                                                               .grupo = 2,
                                                                               .ideEmpregador = New eSocialEnvioLoteEventos.TIdeEmpregador With {.tpInsc = tpInscItem, .nrInsc = nrInscItem},
                                                                               .ideTransmissor = New eSocialEnvioLoteEventos.TIdeTransmissor() With {.tpInsc = CType(Certificado.TpInsc, SByte), .nrInsc = Certificado.NrInsc},
@@ -119,7 +119,7 @@ Public Class My_eSocialEnvioLoteEventos
                 ' Add the credentials to the request to send with them.
                 Using Servi
                     With Servi
-                        .ClientCredentials.ClientCertificate.Certificate = Certificado.kl
+                        .ClientCredentials.ClientCertificate.Certificate = Certificado.Cert
                         xmlServi = .EnviarLoteEventos(oXML)
                         .Close()
                     End With

@@ -3,11 +3,11 @@ Namespace eSocialEnvioLoteEventos
     <XmlType(AnonymousType:=True, [Namespace]:="http://www.esocial.gov.br/schema/lote/eventos/envio/v1_1_1"),
      XmlRoot([Namespace]:="http://www.esocial.gov.br/schema/lote/eventos/envio/v1_1_1", IsNullable:=False)>
     Public Class eSocial
-        Public Property envioLoteEventos As am
+        Public Property envioLoteEventos As TEnvioLoteEventos
     End Class
 
     <XmlType([Namespace]:="http://www.esocial.gov.br/schema/lote/eventos/envio/v1_1_1")>
-    Public Class am
+    Public Class TEnvioLoteEventos
         Public Property ideEmpregador As TIdeEmpregador
         Public Property ideTransmissor As TIdeTransmissor
         Public Property eventos As eSocialEnvioLoteEventosEventos

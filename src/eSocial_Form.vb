@@ -213,10 +213,10 @@ FROM firmas WHERE ativo" & vSQL & " ORDER BY firma"
             End If
 
             '''''''''''''''''''' POPULA O COMBO
-            If Me.Certificado.kl IsNot Nothing Then
+            If Me.Certificado.Cert IsNot Nothing Then
 
                 Dim Lista As New List(Of Object)
-                Lista.Add(New With {.Cert = Me.Certificado.kl, .Key = Me.Certificado.Key, .Desc = Me.Certificado.kl.SubjectName.Name})
+                Lista.Add(New With {.Cert = Me.Certificado.Cert, .Key = Me.Certificado.Key, .Desc = Me.Certificado.Cert.SubjectName.Name})
 
                 Me.cbCertificado.ValueMember = "Cert"
                 Me.cbCertificado.DisplayMember = "Desc"
@@ -428,7 +428,7 @@ FROM firmas WHERE ativo" & vSQL & " ORDER BY firma"
 
     Private Sub eSocial_Form_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' A configured certificate starts with the certificate panel hidden.
-        If Not IsNothing(Me.Certificado.kl) Then Me.BtHideShowCert_Click(Nothing, Nothing)
+        If Not IsNothing(Me.Certificado.Cert) Then Me.BtHideShowCert_Click(Nothing, Nothing)
     End Sub
 
     ''' <summary>
@@ -759,7 +759,7 @@ vbNewLine & Falha.ToString, RetornoFalha), "eSocial", MessageBoxButtons.OK, Mess
             If Not item Is Nothing Then
                 ' Late-bound access to the anonymous list item built in MontaCertificado or
                 ' MudarCertificadoButton_Click.
-                Me.Certificado.kl = item.Cert
+                Me.Certificado.Cert = item.Cert
                 Me.Certificado.Key = item.Key
             End If
 
@@ -1073,7 +1073,7 @@ vbNewLine & Falha.ToString, RetornoFalha), "eSocial", MessageBoxButtons.OK, Mess
                 AssinaXML = False
             End If
 
-            If AssinaXML AndAlso IsNothing(Me.Certificado.kl) Then
+            If AssinaXML AndAlso IsNothing(Me.Certificado.Cert) Then
 
                 If MessageBox.Show("Certificado não selecionado. Selecione antes de continuar." & vbCrLf & vbCrLf & "Desesa selecionar agora?", "eSocial", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
                     ' This opens the panel, picks a certificate and applies it, which also saves
@@ -1083,7 +1083,7 @@ vbNewLine & Falha.ToString, RetornoFalha), "eSocial", MessageBoxButtons.OK, Mess
                     AlterarCertificadoButton_Click(Nothing, Nothing)
                 End If
 
-                If IsNothing(Me.Certificado.kl) Then
+                If IsNothing(Me.Certificado.Cert) Then
                     PnAguarde.Visible = False
                     Application.DoEvents()
                     Exit Sub
