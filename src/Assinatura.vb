@@ -10,7 +10,6 @@ Friend Class Assinatura
     ''' </summary>
     Public Shared Function EscolherCertificado(Optional SerialNumber As String = "") As X509Certificate2
         Dim store As X509Store = New X509Store("MY", StoreLocation.CurrentUser)
-        Dim rsa As RSACryptoServiceProvider = New RSACryptoServiceProvider()
         store.Open(OpenFlags.OpenExistingOnly)
         Dim Certs As X509Certificate2Collection
         ' Only certificates valid now and marked for digital signature are offered; True also
@@ -57,8 +56,7 @@ Friend Class Assinatura
 
         CspParam.ProviderName = ObjRSA.CspKeyContainerInfo.ProviderName
         CspParam.ProviderType = ObjRSA.CspKeyContainerInfo.ProviderType
-        ' Exchange maps to 1, anything else to 2, the signature key.
-        CspParam.KeyNumber = If(ObjRSA.CspKeyContainerInfo.KeyNumber = KeyNumber.Exchange, 1, 2)
+        CspParam.KeyNumber = If(ObjRSA.CspKeyContainerInfo.KeyNumber = KeyNumber.Exchange, KeyNumber.Exchange, KeyNumber.Signature)
         CspParam.KeyContainerName = ObjRSA.CspKeyContainerInfo.KeyContainerName
         Return New RSACryptoServiceProvider(CspParam)
     End Function

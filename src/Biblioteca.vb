@@ -111,7 +111,7 @@ Module Biblioteca
             End If
             Dim sequenciaAtual As Integer = Parametro("eSocialS")
             Dim hh As String = Format(Now, "yyyyMMddHH")
-            Dim Ano As String = Format(Now, "yyyyMMddHHmmss")
+            Dim DataHora As String = Format(Now, "yyyyMMddHHmmss")
             If Parametro("eSocialH") = hh Then
                 sequenciaAtual += 1
             Else
@@ -121,8 +121,8 @@ Module Biblioteca
             Executa("update parametros set valor=" & sequenciaAtual & " where parametro='eSocialS'")
             If tpInsc = 1 Then nrInsc = nrInsc.Substring(0, 8)
             Dim cNrInsc As String = nrInsc.PadRight(14, "0")
-            Dim cAno As String = sequenciaAtual.ToString.PadLeft(5, "0")
-            Return String.Format("ID{0}{1}{2}{3}", tpInsc, cNrInsc, Ano, cAno)
+            Dim cSequencia As String = sequenciaAtual.ToString.PadLeft(5, "0")
+            Return String.Format("ID{0}{1}{2}{3}", tpInsc, cNrInsc, DataHora, cSequencia)
         Catch ex As Exception
             Throw
         End Try

@@ -207,12 +207,12 @@ VALUES (
   fazseq('s2240_agnoc'),
   " & Codigo_s2240 & ",
   '" & Replace(Codagnoc, "'", "''") & "',
-  '" & Dscagnoc.Aptf & "',
+  '" & Dscagnoc.EscapaSql & "',
   '" & Tpaval & "',
   '" & Replace(Intconc, "'", "''") & "',
   '" & Replace(Limtol, "'", "''") & "',
   " & Unmed & ",
-  '" & Tecmedicao.Aptf & "',
+  '" & Tecmedicao.EscapaSql & "',
   '" & Utilizepc & "',
   '" & Eficepc & "',
   '" & Utilizepi & "',
@@ -252,8 +252,8 @@ VALUES (
 VALUES (
   fazseq('s2240_epi'),
   " & Codigo_s2240_agnoc & ",
-  '" & Docaval.Aptf & "',
-  '" & Dscepi.Aptf & "'
+  '" & Docaval.EscapaSql & "',
+  '" & Dscepi.EscapaSql & "'
 ) RETURNING codigo;"
             Using dr As PgSqlDataReader = AbreReader(SQL, Conn)
                 If dr.Read Then

@@ -28,7 +28,7 @@ Module Database
         Return aOut
     End Function
     Function FazSeqESocial(aTabela As String) As Integer
-        Using pg As New PgSqlCommand("UPDATE esocial.esocial_sequencia SET valor = valor + 1 WHERE tabela = '" & aTabela.Aptf & "' RETURNING valor;", Conn)
+        Using pg As New PgSqlCommand("UPDATE esocial.esocial_sequencia SET valor = valor + 1 WHERE tabela = '" & aTabela.EscapaSql & "' RETURNING valor;", Conn)
             Return pg.ExecuteScalar
         End Using
     End Function

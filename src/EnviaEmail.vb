@@ -78,14 +78,14 @@ WHERE a.codfuncionario = (SELECT codfuncionario FROM esocial.esocial_s2240 WHERE
                 Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
                 ' Partial sends carry only the event XML. The attachments column is always empty.
                 Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, nrevento, evento_xml)
-VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & Assunto.Aptf & "', '" & Mensagem.Aptf & "', '', " & NrEvento & ", '" & doc.OuterXml.Aptf & "');")
+VALUES (" & newCod & ", '" & Firma.EscapaSql & "', '" & EmailEmpresa.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Mensagem.EscapaSql & "', '', " & NrEvento & ", '" & doc.OuterXml.EscapaSql & "');")
                 EmailLigacao(NrEvento, codigo, newCod)
             End If
             If funcionario Then
                 Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
                 Database.Executa("
 INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, nrevento, evento_xml)
-VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "', '" & Assunto.Aptf & "', '" & Mensagem.Aptf & "', '', " & NrEvento & ", '" & doc.OuterXml.Aptf & "');")
+VALUES (" & newCod & ", '" & NomePaciente.EscapaSql & "', '" & EmailPaciente.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Mensagem.EscapaSql & "', '', " & NrEvento & ", '" & doc.OuterXml.EscapaSql & "');")
                 EmailLigacao(NrEvento, codigo, newCod)
             End If
         End If
@@ -182,7 +182,7 @@ WHERE e.id = '" & Replace(ID, "'", "''") & "'"
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, evento_xml, retornoevento_xml)
-VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & EvXml.Aptf & "', '" & RevXml.Aptf & "');")
+VALUES (" & newCod & ", '" & Firma.EscapaSql & "', '" & EmailEmpresa.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & EvXml.EscapaSql & "', '" & RevXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         ElseIf empresa Then
             Dim Msg As String = "Nome: {0}" & vbNewLine &
@@ -192,7 +192,7 @@ VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & 
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, evento_xml)
-VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & EvXml.Aptf & "');")
+VALUES (" & newCod & ", '" & Firma.EscapaSql & "', '" & EmailEmpresa.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & EvXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         ElseIf empresarecibo Then
             Dim Msg As String = "Nome: {0}" & vbNewLine &
@@ -203,7 +203,7 @@ VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & 
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, retornoevento_xml)
-VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & RevXml.Aptf & "');")
+VALUES (" & newCod & ", '" & Firma.EscapaSql & "', '" & EmailEmpresa.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & RevXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         End If
 
@@ -217,7 +217,7 @@ VALUES (" & newCod & ", '" & Firma.Aptf & "', '" & EmailEmpresa.Aptf & "', '" & 
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, evento_xml, retornoevento_xml)
-VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & EvXml.Aptf & "', '" & RevXml.Aptf & "');")
+VALUES (" & newCod & ", '" & NomePaciente.EscapaSql & "', '" & EmailPaciente.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & EvXml.EscapaSql & "', '" & RevXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         ElseIf funcionario Then
             Dim Msg As String = "Nome: {0}" & vbNewLine &
@@ -227,7 +227,7 @@ VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, evento_xml)
-VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & EvXml.Aptf & "');")
+VALUES (" & newCod & ", '" & NomePaciente.EscapaSql & "', '" & EmailPaciente.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & EvXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         ElseIf funcionariorecibo Then
             Dim Msg As String = "Nome: {0}" & vbNewLine &
@@ -238,7 +238,7 @@ VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "
             Dim newCod As Integer = Database.vDados("fazseq('envioemail')", "", "")
             Database.Executa("INSERT INTO public.envioemail (codigo, nome, email, assunto, mensagem, anexos, 
 nrevento, retornoevento_xml)
-VALUES (" & newCod & ", '" & NomePaciente.Aptf & "', '" & EmailPaciente.Aptf & "', '" & Assunto.Aptf & "', '" & Msg.Aptf & "', '', " & NrEvento & ", '" & RevXml.Aptf & "');")
+VALUES (" & newCod & ", '" & NomePaciente.EscapaSql & "', '" & EmailPaciente.EscapaSql & "', '" & Assunto.EscapaSql & "', '" & Msg.EscapaSql & "', '', " & NrEvento & ", '" & RevXml.EscapaSql & "');")
             EmailLigacao(NrEvento, codigo, newCod)
         End If
     End Sub

@@ -7,7 +7,7 @@ Imports System.Text
 
 Module Extensions
     <Extension()>
-    Public Function Aptf(aStr As String) As String
+    Public Function EscapaSql(aStr As String) As String
         Return Replace(Replace(aStr, "'", "''"), "\", "/")
     End Function
     <Extension()> _
@@ -41,8 +41,8 @@ Module Extensions
     Public Function DeserializeObject(Of T)(ByVal objString As String) As T
         Dim returnValue As Object = Nothing
         Dim serializer As XmlSerializer = New XmlSerializer(GetType(T))
-        Using stringReader As MemoryStream = New MemoryStream(StringToUTF8ByteArray(objString))
-            Dim xmlTextReader As XmlTextReader = New XmlTextReader(stringReader)
+        Using memoryStream As MemoryStream = New MemoryStream(StringToUTF8ByteArray(objString))
+            Dim xmlTextReader As XmlTextReader = New XmlTextReader(memoryStream)
             xmlTextReader.DtdProcessing = DtdProcessing.Prohibit
             returnValue = serializer.Deserialize(xmlTextReader)
         End Using
@@ -51,7 +51,6 @@ Module Extensions
     End Function
     Private Function StringToUTF8ByteArray(ByVal xmlString As String) As Byte()
         Dim encoding As UTF8Encoding = New UTF8Encoding()
-        Dim byteArray As Byte() = encoding.GetBytes(xmlString)
-        Return byteArray
+        Return encoding.GetBytes(xmlString)
     End Function
 End Module

@@ -264,9 +264,9 @@ VALUES (
   " & Codigo & ",
   '" & SoNro(oDR("cpfresp").ToString) & "',
   " & oDR("ideoc").ToString & ",
-  '" & Aptf(oDR("dscoc").ToString) & "',
-  '" & Aptf(oDR("nroc").ToString) & "',
-  '" & Aptf(oDR("ufoc").ToString) & "'
+  '" & EscapaSql(oDR("dscoc").ToString) & "',
+  '" & EscapaSql(oDR("nroc").ToString) & "',
+  '" & EscapaSql(oDR("ufoc").ToString) & "'
 );")
             Else
                 Throw New Exception("Houve um problema ao obter os dados do responsável pelo ambiente. Verifique se ele está cadastrado devidamente.")

@@ -15,7 +15,7 @@ Public Class envelope
     Public Property processamento_xml As String
     Public Eventos As List(Of envelopeEvento)
     Public Sub insertEnvio(Avulso As Boolean)
-        Dim comandos As PgSqlTransaction = Database.Conn.BeginTransaction
+        Dim transacao As PgSqlTransaction = Database.Conn.BeginTransaction
         Dim cmdText As String
         Try
             ' The key is taken from the sequence before the insert so that each event row can
@@ -34,11 +34,11 @@ Public Class envelope
 )
 VALUES (
   " & codigo & ",
-  '" & protocolo.Aptf & "',
+  '" & protocolo.EscapaSql & "',
   '" & envio_datahora.ToString("yyyy-MM-dd HH:mm:ss") & "',
   " & envio_codstatus & ",
-  '" & envio_dscstatus.Aptf & "',
-  '" & envio_ocorrencias.Aptf & "',
+  '" & envio_dscstatus.EscapaSql & "',
+  '" & envio_ocorrencias.EscapaSql & "',
   @envio_xml
 );"
             Using cmd As New PgSqlCommand(cmdText, Database.Conn)
@@ -53,17 +53,17 @@ VALUES (
                 evento.codigo_envelope = codigo
                 evento.InsertEvento(Avulso)
             Next
-            comandos.Commit()
+            transacao.Commit()
         Catch PgSql As PgSqlException
-            comandos.Rollback()
+            transacao.Rollback()
             Throw PgSql
         Catch ex As Exception
-            comandos.Rollback()
+            transacao.Rollback()
             Throw ex
         End Try
     End Sub
     Public Sub updateProcessamento()
-        Dim comandos As PgSqlTransaction = Database.Conn.BeginTransaction
+        Dim transacao As PgSqlTransaction = Database.Conn.BeginTransaction
         Dim cmdText As String
         Try
             ' The row is located by protocolo, not by codigo, because codigo is only assigned in
@@ -71,11 +71,11 @@ VALUES (
             cmdText = "UPDATE esocial.esocial_envelope SET 
   processamento_datahora = '" & processamento_datahora.ToString("yyyy-MM-dd HH:mm:ss") & "',
   processamento_codstatus = " & processamento_codstatus & ",
-  processamento_dscstatus = '" & processamento_dscstatus.Aptf & "',
+  processamento_dscstatus = '" & processamento_dscstatus.EscapaSql & "',
   processamento_tempo_estimado_conclusao = " & processamento_tempo_estimado_conclusao & ",
-  processamento_ocorrencias = '" & processamento_ocorrencias.Aptf & "',
+  processamento_ocorrencias = '" & processamento_ocorrencias.EscapaSql & "',
   processamento_xml = @processamento_xml
-WHERE protocolo = '" & protocolo.Aptf & "';"
+WHERE protocolo = '" & protocolo.EscapaSql & "';"
             Using cmd As New PgSqlCommand(cmdText, Database.Conn)
                 cmd.Parameters.Add("@processamento_xml", PgSqlType.VarChar, processamento_xml.Length).Value = processamento_xml
                 cmd.ExecuteNonQuery()
@@ -84,12 +84,12 @@ WHERE protocolo = '" & protocolo.Aptf & "';"
             For Each evento As envelopeEvento In Eventos
                 evento.UpdateEvento()
             Next
-            comandos.Commit()
+            transacao.Commit()
         Catch PgSql As PgSqlException
-            comandos.Rollback()
+            transacao.Rollback()
             Throw PgSql
         Catch ex As Exception
-            comandos.Rollback()
+            transacao.Rollback()
             Throw ex
         End Try
     End Sub
