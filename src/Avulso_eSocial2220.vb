@@ -93,15 +93,15 @@ Public Class Avulso_eSocial2220
         'identificação Evento
         evtMonit.ideEvento = New T_ideEvento_trab() With {
             .tpAmb = Certificado.TpAmb,
-            .procEmi = 1,
+            .procEmi = TS_procEmi.Item1,
             .verProc = "2.4.02"
                                }
 
         'Identificação de Retificação do Evento  
         If S2220.NrRecibo.Trim() = "" Then
-            evtMonit.ideEvento.indRetif = 1
+            evtMonit.ideEvento.indRetif = TS_indRetif.Item1
         Else
-            evtMonit.ideEvento.indRetif = 2
+            evtMonit.ideEvento.indRetif = TS_indRetif.Item2
             evtMonit.ideEvento.nrRecibo = RemoverAcentos(S2220.NrRecibo.Trim)
         End If
 
@@ -187,7 +187,7 @@ Public Class Avulso_eSocial2220
 
     Private Function GetExames() As eSocialEvtMonitExMedOcupAsoExame()
 
-        Dim y As eSocialEvtMonitExMedOcupAsoExame() = {}
+        Dim ListaExames As eSocialEvtMonitExMedOcupAsoExame() = {}
 
         For Each Exame As ClassS2220.Exames In S2220.LstExames
 
@@ -207,15 +207,15 @@ Public Class Avulso_eSocial2220
                 exam.ordExameSpecified = False
             End If
 
-            y.Add(exam)
+            ListaExames.Add(exam)
         Next
 
         ' An ASO with no exams is reported through aMsg here, not thrown.
-        If y.Length < 1 Then
+        If ListaExames.Length < 1 Then
             aMsg &= "-Não existem exames realizados." & vbCrLf
         End If
 
-        Return y
+        Return ListaExames
     End Function
 
     Private Function GetMedico() As eSocialEvtMonitExMedOcupAsoMedico

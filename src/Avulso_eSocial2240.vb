@@ -99,15 +99,15 @@ Public Class Avulso_eSocial2240
         'identificação Evento
         ExpRisco.ideEvento = New T_ideEvento_trab() With {
             .tpAmb = Certificado.TpAmb,
-            .procEmi = 1,
+            .procEmi = TS_procEmi.Item1,
             .verProc = "2.4.02"
                                }
 
         'Identificação de Retificação do Evento  
         If S2240.NrRecibo.Trim() = "" Then
-            ExpRisco.ideEvento.indRetif = 1
+            ExpRisco.ideEvento.indRetif = TS_indRetif.Item1
         Else
-            ExpRisco.ideEvento.indRetif = 2
+            ExpRisco.ideEvento.indRetif = TS_indRetif.Item2
             ExpRisco.ideEvento.nrRecibo = RemoverAcentos(S2240.NrRecibo.Trim)
         End If
 

@@ -18,15 +18,13 @@ Public Class My_eSocial2210
     Public oDoc As XmlDocument
 
     Private Function EvtCAT() As eSocial2210_2026_07_01.eSocialEvtCAT
-        Dim _EvtCAT = New eSocial2210_2026_07_01.eSocialEvtCAT With {
+        Return New eSocial2210_2026_07_01.eSocialEvtCAT With {
             .Id = Biblioteca.IDeSocial(tpInsc, nrInsc),
             .ideEvento = IdeEvento(eSocial_s2210.Nrrecibo, Certificado.TpAmb),
             .ideEmpregador = New eSocial2210_2026_07_01.T_ideEmpregador With {.tpInsc = tpInsc, .nrInsc = nrInsc},
             .ideVinculo = IdeVinculo(cpfTrab, matricula, codCateg),
             .cat = Cat(eSocial_s2210)
         }
-
-        Return _EvtCAT
     End Function
 
     Friend Shared Function IdeEvento(Nrrecibo As String, TpAmb As Short) As eSocial2210_2026_07_01.T_ideEvento_trab

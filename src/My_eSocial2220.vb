@@ -95,16 +95,16 @@ WHERE c.codaso = " & Codigo_Aso
                         evtMonit.Id = IDeSocial(xASO("cgccpfcnpj"), Insc)
                         evtMonit.ideEvento = New T_ideEvento_trab With {
                             .tpAmb = Certificado.TpAmb,
-                            .procEmi = 1,
+                            .procEmi = TS_procEmi.Item1,
                             .verProc = "2.4.02"
                         }
                         ' An empty receipt means the event is being sent for the first time
                         ' (indRetif 1). A stored receipt turns it into a rectification of that
                         ' receipt (indRetif 2).
                         If xASO("esocial").ToString.Trim = "" Then
-                            evtMonit.ideEvento.indRetif = 1
+                            evtMonit.ideEvento.indRetif = TS_indRetif.Item1
                         Else
-                            evtMonit.ideEvento.indRetif = 2
+                            evtMonit.ideEvento.indRetif = TS_indRetif.Item2
                             evtMonit.ideEvento.nrRecibo = RemoverAcentos(xASO("esocial").ToString.Trim)
                         End If
 
@@ -169,7 +169,7 @@ WHERE c.codaso = " & Codigo_Aso
                                             Case 281 ' 0281 	RETORNO AO TRABALHO 	Deve ser utilizado quando o exame tiver correspondência com as atividades de RETORNO AO TRABALHO (ATO DECM N.º 001/2017).
                                                 xExame.ordExameSpecified = True
                                                 Dim dtAux As New DateTime
-                                                Dim cmd_affia As String = "
+                                                Dim sqlPrimeiroRetorno As String = "
 SELECT c.data FROM asos a
 LEFT JOIN corpoasos c ON c.codaso = a.codaso
 LEFT JOIN tpexame e ON e.codtpexame = c.codtpexame
@@ -178,8 +178,8 @@ SELECT codpaciente FROM asos WHERE codaso = " & Codigo_Aso & ")
 ORDER BY c.data, c.codaso LIMIT 1"
                                                 ' The current exam matches this query itself, so at
                                                 ' least its own date comes back.
-                                                Using da As New PgSqlCommand(cmd_affia, Conn)
-                                                    dtAux = da.ExecuteScalar
+                                                Using Cmd As New PgSqlCommand(sqlPrimeiroRetorno, Conn)
+                                                    dtAux = Cmd.ExecuteScalar
                                                 End Using
                                                 If xExame.dtExm = dtAux Then
                                                     xExame.ordExame = 1

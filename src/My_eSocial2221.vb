@@ -18,15 +18,13 @@ Public Class My_eSocial2221
     Public oDoc As XmlDocument
 
     Private Function EvtToxic() As eSocial2221_2026_07_01.eSocialEvtToxic
-        Dim _EvtToxic = New eSocial2221_2026_07_01.eSocialEvtToxic With {
+        Return New eSocial2221_2026_07_01.eSocialEvtToxic With {
             .Id = Biblioteca.IDeSocial(tpInsc, nrInsc),
             .ideEvento = IdeEvento(),
             .ideEmpregador = IdeEmpregador(),
             .ideVinculo = IdeVinculo(),
             .toxicologico = Toxicologico()
         }
-
-        Return _EvtToxic
     End Function
 
     Private Function IdeEvento() As eSocial2221_2026_07_01.T_ideEvento_trab_PJ_sem_simplificado
@@ -47,11 +45,10 @@ Public Class My_eSocial2221
     End Function
 
     Private Function IdeEmpregador() As eSocial2221_2026_07_01.T_ideEmpregador
-        Dim _IdeEmpregador = New eSocial2221_2026_07_01.T_ideEmpregador With {
+        Return New eSocial2221_2026_07_01.T_ideEmpregador With {
             .tpInsc = tpInsc,
             .nrInsc = nrInsc
         }
-        Return _IdeEmpregador
     End Function
 
     Private Function IdeVinculo() As eSocial2221_2026_07_01.eSocialEvtToxicIdeVinculo

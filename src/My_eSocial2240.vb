@@ -303,13 +303,13 @@ VALUES (
                         mEvento.Id = IDeSocial(oDR("ideempregador_tpinsc"), ideempregador_nrinsc)
                         ' tpAmb comes from the certificate, and procEmi and verProc are fixed
                         ' here, not read from the stored row.
-                        mEvento.ideEvento = New T_ideEvento_trab With {.tpAmb = Certificado.TpAmb, .procEmi = 1, .verProc = "2.4.02"}
+                        mEvento.ideEvento = New T_ideEvento_trab With {.tpAmb = Certificado.TpAmb, .procEmi = TS_procEmi.Item1, .verProc = "2.4.02"}
                         ' Any value other than 1 is sent as 2, and then the receipt number of the
                         ' event being corrected is required.
                         If oDR("ideevento_indretif") = 1 Then
-                            mEvento.ideEvento.indRetif = 1
+                            mEvento.ideEvento.indRetif = TS_indRetif.Item1
                         Else
-                            mEvento.ideEvento.indRetif = 2
+                            mEvento.ideEvento.indRetif = TS_indRetif.Item2
                             mEvento.ideEvento.nrRecibo = RemoverAcentos(oDR("ideevento_nrrecibo"))
                         End If
                         mEvento.ideEmpregador = New T_ideEmpregador With {.tpInsc = oDR("ideempregador_tpinsc"), .nrInsc = ideempregador_nrinsc}
@@ -370,10 +370,10 @@ FROM public.funcionarios fun
 LEFT JOIN public.firmas fir ON fir.codfirma = fun.codfirma
 LEFT JOIN public.pacientes p ON p.codpaci = fun.codpaci
 WHERE fun.codfuncionario = " & oDR("codfuncionario")
-                        Using x = AbreReader(SQL, Conn)
-                            If x.Read Then
-                                Dim codarquivo As Integer = x("codarquivo")
-                                Dim codpaci As Integer = x("codpaci")
+                        Using oDRFunc = AbreReader(SQL, Conn)
+                            If oDRFunc.Read Then
+                                Dim codarquivo As Integer = oDRFunc("codarquivo")
+                                Dim codpaci As Integer = oDRFunc("codpaci")
                             Else
                                 Throw New Exception("Houve um problema ao carregar as informações da empresa!")
                             End If

@@ -56,16 +56,16 @@ Public Class My_eSocialEnvioLoteEventos
 
                 ' The grouping key is nrInsc alone, so tpInsc comes from the first document of
                 ' each group.
-                Dim Enveloper_Evento = lista.Find(Function(x) x.nrInsc = nrInsc)
-                If IsNothing(Enveloper_Evento) Then
+                Dim EnvelopeEmpresa = lista.Find(Function(x) x.nrInsc = nrInsc)
+                If IsNothing(EnvelopeEmpresa) Then
                     ' Starts as a zero-length array.
                     Dim Evento(-1) As eSocialEnvioLoteEventos.TArquivoEsocial
                     Dim Envelope_Eventos As New List(Of envelopeEvento)
-                    Enveloper_Evento = New With {.tpInsc = tpInsc, .nrInsc = nrInsc, .Eventos = Evento, .envelopeEventos = Envelope_Eventos}
-                    lista.Add(Enveloper_Evento)
+                    EnvelopeEmpresa = New With {.tpInsc = tpInsc, .nrInsc = nrInsc, .Eventos = Evento, .envelopeEventos = Envelope_Eventos}
+                    lista.Add(EnvelopeEmpresa)
                 End If
                 ' The whole document root is embedded as the event content.
-                Extensions.Add(Enveloper_Evento.Eventos, New eSocialEnvioLoteEventos.TArquivoEsocial With {.Id = id, .Any = doc.DocumentElement})
+                Extensions.Add(EnvelopeEmpresa.Eventos, New eSocialEnvioLoteEventos.TArquivoEsocial With {.Id = id, .Any = doc.DocumentElement})
 
                 ' ----------- Update_envelope_Evento -------------
                 Dim logoEvento As New envelopeEvento With {
@@ -74,7 +74,7 @@ Public Class My_eSocialEnvioLoteEventos
                 .id = id,
                 .EventoXML = doc.OuterXml
                 }
-                Enveloper_Evento.envelopeEventos.Add(logoEvento)
+                EnvelopeEmpresa.envelopeEventos.Add(logoEvento)
 
             Next
 

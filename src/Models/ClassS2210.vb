@@ -156,9 +156,9 @@ Public Class ClassS2210
           funcionario_id = :funcionario_id
         ORDER BY dtacid, hracid;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 ' The value is bound as a parameter rather than pasted into the SQL text, so
                 ' FuncionarioId cannot change the statement.
                 Cmd.Parameters.Add(":funcionario_id", PgSqlType.Int).Value = FuncionarioId
@@ -305,9 +305,9 @@ Public Class ClassS2210
           id = :id
         ;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 Cmd.Parameters.Add(":id", PgSqlType.Int).Value = id
                 Using dr = Await Cmd.ExecuteReaderAsync
                     ' id is the key, so at most one row comes back. The Return inside the loop
@@ -507,9 +507,9 @@ Public Class ClassS2210
           :unidadeatendimento
         ) RETURNING id;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 ' Types and sizes must stay the same as in UpdateAsync so that both statements
                 ' write each column the same way. Fields passed without DB.NothingToDBNull are the
                 ' ones the readers take as never NULL. The others send SQL NULL when they hold
@@ -654,9 +654,9 @@ Public Class ClassS2210
           id = :id
         ;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 Cmd.Parameters.Add(":id", PgSqlType.Int).Value = Me._id
                 Cmd.Parameters.Add(":codigo_pessoa", PgSqlType.Int).Value = Me._codigo_pessoa
                 Cmd.Parameters.Add(":nrrecibo", PgSqlType.VarChar, 23).Value = DB.NothingToDBNull(Me._nrrecibo)
@@ -733,9 +733,9 @@ Public Class ClassS2210
     Public Async Function DeleteAsync() As Task(Of Integer)
         Dim SQL As String = "DELETE FROM eventos_avulsos.s2210 WHERE id = :id;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 Cmd.Parameters.Add(":id", PgSqlType.Int).Value = Me._id
                 Return Await Cmd.ExecuteNonQueryAsync()
             End Using
@@ -751,9 +751,9 @@ Public Class ClassS2210
     Public Shared Async Function DeleteAsync(id As Integer) As Task(Of Integer)
         Dim SQL As String = "DELETE FROM eventos_avulsos.s2210 WHERE id = :id;"
 
-        Dim strConn = Await Connection.GetConnAsync
+        Dim conn = Await Connection.GetConnAsync
         Try
-            Using Cmd As New PgSqlCommand(SQL, strConn)
+            Using Cmd As New PgSqlCommand(SQL, conn)
                 Cmd.Parameters.Add(":id", PgSqlType.Int).Value = id
                 Return Await Cmd.ExecuteNonQueryAsync()
             End Using
