@@ -15,7 +15,7 @@ Public Class Historico
         ' Add any initialization after the InitializeComponent() call.
         Me._evento = evento
         Me._id = id
-        FormLoad()
+        CarregaHistorico()
 
         ' Runs after filling, so each header takes the same alignment as its cells.
         For Each column As DataGridViewColumn In Me.Dgv.Columns
@@ -24,7 +24,7 @@ Public Class Historico
 
     End Sub
 
-    Private Sub FormLoad()
+    Private Sub CarregaHistorico()
         ' Each code reads a different envelope table, and _id is matched against a different key
         ' in each.
         Select Case _evento

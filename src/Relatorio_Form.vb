@@ -143,7 +143,6 @@ FROM firmas WHERE ativo" & VarFirmasSql & " ORDER BY firma"
         Dim whereEvt2240 As String = ""
         Dim whereEvt2210 As String = ""
 
-        Dim SQLRET As String
         Dim SQLEvt2210 As String
         Dim SQLEvt2221 As String
         Dim SQLEvt2220 As String = ""
@@ -159,9 +158,7 @@ FROM firmas WHERE ativo" & VarFirmasSql & " ORDER BY firma"
             ' operator's avulso events. No firm or period filter from MontaSQL applies.
             If Operador.UsuarioQuavetixApp AndAlso ComboBoxFirma.SelectedValue = 0 Then
 
-                SQLRET = MontaSQLAvulso()
-
-                Return SQLRET
+                Return MontaSQLAvulso()
 
             ElseIf ComboBoxFirma.SelectedValue = 0 Then
 
@@ -439,9 +436,7 @@ UNION ALL
         ' 2220, 2221, 2240, then the optional avulso part, which brings its own leading UNION ALL.
         ' All parts must keep the same 10 columns in the same order. Column names come from the
         ' first SELECT.
-        SQLRET = SQLEvt2210 & SQLEvt2220 & vbNewLine & vbNewLine & "UNION ALL" & vbNewLine & vbNewLine & SQLEvt2221 & SQLEvt2240 & SQLAvulso
-
-        Return SQLRET
+        Return SQLEvt2210 & SQLEvt2220 & vbNewLine & vbNewLine & "UNION ALL" & vbNewLine & vbNewLine & SQLEvt2221 & SQLEvt2240 & SQLAvulso
 
     End Function
 
@@ -481,7 +476,7 @@ UNION ALL
         End If
 
         ' 2220
-        Dim SQLEvt2220 As String = "SELECT * FROM (
+        Return "SELECT * FROM (
 SELECT 
   e.codigo AS codigo_evento,
   '2220' AS evento,
@@ -523,8 +518,6 @@ LEFT JOIN esocial.esocial_envelope envelope ON envelope.codigo = env.codigo_enve
 WHERE p.codoperador = " & Operador.CodigoUsuario & " AND " & whereStatus & " AND
 (env.codigo ISNULL OR env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2240_avulso GROUP BY cods2240))
 ) tab ORDER BY evento"
-
-        MontaSQLAvulso = SQLEvt2220
 
 
     End Function
@@ -579,7 +572,7 @@ WHERE p.codoperador = " & Operador.CodigoUsuario & " AND " & whereStatus & " AND
         End If
 
         ' 2220
-        Dim SQLEvt2220 As String = "SELECT * FROM (
+        Return "SELECT * FROM (
 SELECT 
   e.codigo AS codigo_evento,
   '2220' AS evento,
@@ -622,8 +615,6 @@ LEFT JOIN public.senha s ON s.codoperador = p.codoperador
 WHERE" & whereUsuario & " (" & whereStatus & " AND
 env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2240_avulso GROUP BY cods2240)))
 ) tab ORDER BY evento"
-
-        MontaSQLSomenteAvulso = SQLEvt2220
 
     End Function
 
@@ -718,9 +709,9 @@ env.codigo IN (SELECT MAX(codigo) FROM esocial.esocial_envelope_s2240_avulso GRO
                 REPORT.Text = "Relatório"
 
                 ' Corpo do relatório
-                Dim pDtSrch As New Microsoft.Reporting.WinForms.ReportDataSource("DataSetCorpo", lCorpoRelatorio)
-                REPORT.ReportViewer1.LocalReport.DataSources.Add(pDtSrch)
-                pDtSrch.Value = lCorpoRelatorio
+                Dim pDtCorpo As New Microsoft.Reporting.WinForms.ReportDataSource("DataSetCorpo", lCorpoRelatorio)
+                REPORT.ReportViewer1.LocalReport.DataSources.Add(pDtCorpo)
+                pDtCorpo.Value = lCorpoRelatorio
 
                 ' Detalhe do relatório
                 Dim pDtDados As New Microsoft.Reporting.WinForms.ReportDataSource("DataSetDados", lDadosRelatorio)

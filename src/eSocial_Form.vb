@@ -381,14 +381,14 @@ FROM firmas WHERE ativo" & vSQL & " ORDER BY firma"
 
             Try
 
-                Dim FileLines() As String = System.IO.File.ReadAllText(Caminho & Arquivo).Split("|")
+                Dim Campos() As String = System.IO.File.ReadAllText(Caminho & Arquivo).Split("|")
 
-                Me.txtLocaleSocial.Text = FileLines(0)
+                Me.txtLocaleSocial.Text = Campos(0)
 
-                Dim TpAmb As String = FileLines(1)
-                Dim NrSerCert As String = FileLines(2)
-                Dim TpInsc As String = FileLines(3)
-                Dim NrInsc As String = FileLines(4)
+                Dim TpAmb As String = Campos(1)
+                Dim NrSerCert As String = Campos(2)
+                Dim TpInsc As String = Campos(3)
+                Dim NrInsc As String = Campos(4)
 
                 Me.Certificado = New Certificado(NrSerCert, TpAmb, TpInsc, NrInsc)
 
@@ -523,9 +523,9 @@ VALUES (" & CodigoEvento & ", " & ResultadoEvento & ");")
     Private Sub btEnviar_Click(sender As Object, e As EventArgs) Handles btEnviar.Click
 
         ' The standalone send applies only to app users with code 0 selected.
-        Dim UsuarioQuavetixApp As Boolean = Operador.UsuarioQuavetixApp AndAlso cbFirmas.SelectedValue = 0
+        Dim Avulso As Boolean = Operador.UsuarioQuavetixApp AndAlso cbFirmas.SelectedValue = 0
 
-        My_eSocialEnvioLoteEventos.EnviarLoteEventos(ListDoc, Me.Certificado, UsuarioQuavetixApp)
+        My_eSocialEnvioLoteEventos.EnviarLoteEventos(ListDoc, Me.Certificado, Avulso)
 
         ListDoc = Nothing
 
@@ -771,13 +771,13 @@ vbNewLine & Falha.ToString, RetornoFalha), "eSocial", MessageBoxButtons.OK, Mess
 
             Me.CertificadoPanel.Enabled = False
             Me.GroupBox1.Enabled = True
-            Me.AlterarCertificadoButton.Text = "A l t e r a r" & Chr(13) & Chr(10) & "D a d o s   D o" & Chr(13) & Chr(10) & "C e r t i f i c a d o"
+            Me.AlterarCertificadoButton.Text = "A l t e r a r" & vbCrLf & "D a d o s   D o" & vbCrLf & "C e r t i f i c a d o"
 
         Else
 
             Me.CertificadoPanel.Enabled = True
             Me.GroupBox1.Enabled = False
-            Me.AlterarCertificadoButton.Text = "A p l i c a r" & Chr(13) & Chr(10) & "C o n f i g u r a ç ã o"
+            Me.AlterarCertificadoButton.Text = "A p l i c a r" & vbCrLf & "C o n f i g u r a ç ã o"
 
         End If
 
@@ -943,8 +943,8 @@ vbNewLine & Falha.ToString, RetornoFalha), "eSocial", MessageBoxButtons.OK, Mess
 
             Using XHistorico As New Historico(selectedRow.Cells(evento_cln.Index).Value, selectedRow.Cells(codigo_cln.Index).Value)
 
-                XHistorico.InfoLabel.Text = "Funcionário: " & selectedRow.Cells(funcionario_cln.Index).Value & Chr(13) & Chr(10) &
-                    "Evento: " & selectedRow.Cells(EventoDisplayCln.Index).Value & Chr(13) & Chr(10) &
+                XHistorico.InfoLabel.Text = "Funcionário: " & selectedRow.Cells(funcionario_cln.Index).Value & vbCrLf &
+                    "Evento: " & selectedRow.Cells(EventoDisplayCln.Index).Value & vbCrLf &
                     "Codigo: " & CInt(selectedRow.Cells(codigo_cln.Index).Value).ToString("N0")
 
                 XHistorico.ShowDialog()

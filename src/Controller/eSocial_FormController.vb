@@ -594,9 +594,6 @@ LEFT JOIN esocial.s3000_s2240 l ON l.codigo_s3000 = e.codigo_s3000 GROUP BY l.co
 
             End Select
 
-            ' This local copy hides the field of the same name and has the same characters.
-            Dim trimPulo As Char() = {vbCr, vbLf, vbCr}
-
             ' The outer SELECT lets the ORDER BY sort the combined union by name, then event, then
             ' date. CodigoPaciente receives codigo_pessoa from eventos_avulsos.pessoas.
             Dim str As String = "SELECT * FROM (
